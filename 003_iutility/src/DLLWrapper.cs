@@ -652,8 +652,8 @@ namespace iutility
                     PlineWItem item = new PlineWItem();
                     item.DisplayMember = node.InnerXml;
                     item.ValueMember = node.InnerXml;
-                    // A node without isCustom throws here, and the fallback list then replaces
-                    // every width read so far.
+                    // A node without isCustom throws here, and the built-in widths are then
+                    // added after the widths read so far.
                     item.IsCustom = (node.Attributes["isCustom"].Value.ToString().ToLower() == "true" ? true : false);
                     if (node.Attributes["Id"] != null)
                     {
@@ -844,8 +844,8 @@ namespace iutility
             }
             catch (Exception)
             {
-                // The built-in XML is parsed but nothing is added from it, so on failure the
-                // returned map keeps only the entries read before the error.
+                // Used when the file is missing or invalid: the built-in heights follow the
+                // entries read before the error, and nothing is written back to disk.
                 XmlDocument XmlD = new XmlDocument();
                 string Th = "<configuration>"
                 + "<TextHeights>"
@@ -861,7 +861,12 @@ namespace iutility
 
                 XmlD.LoadXml(Th);
                 XmlNodeList nodeList = XmlD.GetElementsByTagName("TextHeight");
-
+                foreach (XmlNode node in nodeList)
+                {
+                    string DisplayText = node.Attributes["DisplayText"].Value;
+                    mList[DisplayText] = node.InnerXml;
+                    currentHeightList.Add(new HeightItem { DisplayMember = DisplayText, ValueMember = node.InnerXml });
+                }
             }
             return mList;
         }

@@ -242,7 +242,7 @@ namespace BrameTro
                 {
                     richtxt.AppendText(Environment.NewLine + msg);
                     richtxt.ScrollToEnd();
-                    richtxt.Refresh();
+                    richtxt.UpdateLayout();
                 }), null);
             }
         }
@@ -1804,8 +1804,8 @@ namespace BrameTro
             }
 
             // A product that is already registered goes straight to copying. When it is not
-            // registered, an LT product stays on the current page and any other product goes to
-            // copying.
+            // registered, an LT product gets the page that tells it needs a bought licence and any
+            // other product goes to copying.
             if (Vars.AlreadyRegistered == "true")
             {
                 dockPanel1.Children.Clear();
@@ -1815,6 +1815,7 @@ namespace BrameTro
             {
                 if (Convert.ToString(item[0]).Contains("LT"))
                 {
+                    LoadUIBuyLT();
                 }
                 else
                 {
@@ -1857,9 +1858,9 @@ namespace BrameTro
             var ok = false;
             #region Original
 
-            // The copier is chosen with a case-insensitive "lt" match on the product name.
-            // IsAutoCADLT above uses a case-sensitive "LT" match instead.
-            if (CurrentProductName.ToLower().Contains("lt"))
+            // The copier is chosen by the case-sensitive "LT" match of IsAutoCADLT, so a name
+            // that only contains "lt", such as "Ultimate", is not taken for LT.
+            if (IsAutoCADLT)
             {
                 CopyfileLT copyfile = new CopyfileLT();
                 AsyncCopyfile worker = new AsyncCopyfile(copyfile.copy);
@@ -2055,8 +2056,15 @@ namespace BrameTro
                 else if (System.Windows.Forms.DialogResult.Retry == dialog)
                 {
                     // Repair reuses the folder that holds the uninstall log as the install
-                    // location.
+                    // location. Its .in list names the product installed there (folder$name$key).
                     Vars.RepairPath = (new FileInfo(UninstallPath)).Directory.FullName;
+                    Vars.IxdeRopath = Vars.RepairPath;
+                    if (File.Exists(Vars.RepairPath + "\\" + Vars.vvsfilename + ".in"))
+                    {
+                        var installed = File.ReadAllLines(Vars.RepairPath + "\\" + Vars.vvsfilename + ".in")[0].Split('$');
+                        Vars.ProductToRepair = installed[1];
+                        Vars.RepairRegKey = installed[2];
+                    }
                     Vars.IsRepairMode = InstallMode.Repair;
                 }
                 else

@@ -138,7 +138,7 @@ namespace BrameTro
 
                     // A false result means nothing could be carried over from an earlier install.
                     // The code below then resets everything to a fresh 30-day unregistered trial.
-                    bool bln = CopyValueFromRegistryAfterCleanup3xy();
+                    bool bln = CopyValueFromRegistry();
                     if (bln == false)
                     {
                         

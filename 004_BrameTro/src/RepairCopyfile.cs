@@ -2131,20 +2131,20 @@ namespace BrameTro
                     File.Move(Vars.IxdeRopath + "\\IxdeRoBRAND_getApplicationStatus.lsp", ac[1] + "\\IxdeRoBRAND_getApplicationStatus.lsp");
                     File.Move(Vars.IxdeRopath + "\\IxdeRoBRANDgetApplicationStatus.dll", ac[1] + "\\IxdeRoBRANDgetApplicationStatus.dll");
 
-                    // Each PrintStyleFolder entry is used as a full destination file path, not a
-                    // folder. An entry equal to the source path is skipped, because File.Copy onto
-                    // itself throws.
+                    // Each PrintStyleFolder entry is a folder that receives both .ctb files under
+                    // their own names. An entry equal to the source folder is skipped, because
+                    // File.Copy onto itself throws.
                     for (int p = 0; p < Vars.PrintStyleFolder.Count; p++)
                     {
                         FileInfo source = new FileInfo(Vars.IxdeRopath + "\\BRAND.ctb");
-                        FileInfo target = new FileInfo(Vars.PrintStyleFolder[p]);
+                        FileInfo target = new FileInfo(Vars.PrintStyleFolder[p] + "\\" + source.Name);
                         if (source.FullName.ToLower() != target.FullName.ToLower())
                             File.Copy(source.FullName, target.FullName, true);
                     }
                     for (int p = 0; p < Vars.PrintStyleFolder.Count; p++)
                     {
                         FileInfo source = new FileInfo(Vars.IxdeRopath + "\\BRAND10212.ctb");
-                        FileInfo target = new FileInfo(Vars.PrintStyleFolder[p]);
+                        FileInfo target = new FileInfo(Vars.PrintStyleFolder[p] + "\\" + source.Name);
                         if (source.FullName.ToLower() != target.FullName.ToLower())
                             File.Copy(source.FullName, target.FullName, true);
                     }
@@ -2193,7 +2193,7 @@ namespace BrameTro
                 thread.Start();
                 // Runs after all file work. If it throws, the outer catch returns false even
                 // though files and startup scripts were already changed; nothing is rolled back.
-                doRegister();
+                if (registerAfterCopy) doRegister();
                 return true;
 
             }

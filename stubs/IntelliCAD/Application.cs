@@ -38,6 +38,7 @@ namespace IntelliCAD
             Documents = new Documents(this);
             PlotManager = new PlotManager(this);
             IntellicadDotNetLoader.RunObjectsTable.Register(this);
+            Documents.Add(); // the program starts with a new drawing open
         }
 
         Application Application.Application { get { return this; } }
@@ -64,7 +65,7 @@ namespace IntelliCAD
     /// them elsewhere.</summary>
     public class PreferencesFiles
     {
-        static readonly string Here = Path.GetDirectoryName(typeof(PreferencesFiles).Assembly.Location);
+        static readonly string Here = AppDomain.CurrentDomain.BaseDirectory;
         public string PrinterConfigPath { get; set; } = Environment.GetEnvironmentVariable("ICAD_PLOTTERS") ?? Path.Combine(Here, "Plotters");
         public string PrintStylePath { get; set; } = Environment.GetEnvironmentVariable("ICAD_PLOTSTYLES") ?? Path.Combine(Here, "Plot Styles");
         public string PrintOutputPath { get; set; } = Path.GetTempPath();

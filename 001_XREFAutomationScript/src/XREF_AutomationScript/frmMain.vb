@@ -205,6 +205,7 @@ Public Class frmMain
         End If
         If (FolderBrowserDialog1.ShowDialog() = System.Windows.Forms.DialogResult.OK) Then
             g_TEMPLATE_PATH_Var = FolderBrowserDialog1.SelectedPath
+            g_IniKeys("TEMPLATE_PATH") = g_TEMPLATE_PATH_Var & "\"
             txtTemplateDrawing.Text = g_TEMPLATE_PATH_Var
             last_selected_template = txtTemplateDrawing.Text
         End If

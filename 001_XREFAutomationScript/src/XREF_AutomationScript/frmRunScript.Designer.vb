@@ -41,7 +41,6 @@ Partial Class frmRunScript
         Me.Label2.Size = New System.Drawing.Size(143, 13)
         Me.Label2.TabIndex = 14
         Me.Label2.Text = "Select Folder to Run Script..."
-        Me.Label2.Visible = False
         '
         'BrowseDwgPath
         '
@@ -52,7 +51,6 @@ Partial Class frmRunScript
         Me.BrowseDwgPath.TabIndex = 13
         Me.BrowseDwgPath.Text = "Browse"
         Me.BrowseDwgPath.UseVisualStyleBackColor = True
-        Me.BrowseDwgPath.Visible = False
         '
         'ScriptPath
         '
@@ -62,7 +60,6 @@ Partial Class frmRunScript
         Me.ScriptPath.Name = "ScriptPath"
         Me.ScriptPath.Size = New System.Drawing.Size(289, 20)
         Me.ScriptPath.TabIndex = 12
-        Me.ScriptPath.Visible = False
         '
         'OpenFileDialog1
         '
