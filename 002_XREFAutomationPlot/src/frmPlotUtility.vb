@@ -91,6 +91,7 @@ Public Class frmPlotUtility
         RAP.PublicModule.g_ADTApplication2.Quit()
         lblMessage.Visible = True
         lblMessage.Text = "Plot Completed Sucessfully"
+        objStopSlider.Invoke()
     End Sub
 
     ''' <summary>
@@ -128,6 +129,7 @@ Public Class frmPlotUtility
         RAP.PublicModule.g_ADTApplication2.Quit()
         lblMessage.Visible = True
         lblMessage.Text = "Plot Completed Sucessfully"
+        objStopSlider.Invoke()
     End Sub
     Private Sub frmPlot_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim outputPath As String
@@ -240,6 +242,7 @@ Public Class frmPlotUtility
             row("plan_name") = Name
             row("dwg_name") = DwgName
             row("paper_size") = s.Split("=")(1)
+            RAP.PublicModule.PaperSizeDT.Rows.Add(row)
 
         Next
 
@@ -551,6 +554,7 @@ Public Class frmPlotUtility
                 Dim plotsettingfound As Boolean
                 For Each objplotsetting In RAP.PublicModule.g_ActiveModelDocument.PlotConfigurations
                     If objplotsetting.Name.ToLower = ObjLayout.Name.ToLower Then
+                        plotsettingfound = True
                         Exit For
                     End If
                 Next

@@ -136,6 +136,9 @@ namespace IntelliCAD
             foreach (var c in commands) yield return "command " + c;
         }
 
+        /// <summary>A layer line is "NAME|FROZEN"; a reference's layer NAME holds a "|" too.</summary>
+        internal static string LayerName(string line) { int i = line.LastIndexOf('|'); return i < 0 ? line : line.Substring(0, i); }
+
         /// <summary>Reads a drawing saved by this stand-in; lines it does not know are skipped.</summary>
         internal void Load(string file)
         {
@@ -148,7 +151,7 @@ namespace IntelliCAD
                 switch (line.Substring(0, sp))
                 {
                     case "var": variables[rest.Split('=')[0]] = rest.Substring(rest.IndexOf('=') + 1); break;
-                    case "layer": Layers.items.Add(new Layer(f[0]) { Freeze = f.Length > 1 && f[1] == "1" }); break;
+                    case "layer": Layers.items.Add(new Layer(LayerName(rest)) { Freeze = rest.EndsWith("|1") }); break;
                     case "layout": Layouts.paper.Add(new Layout(rest)); break;
                     case "insert": PaperSpace.items.Add(new BlockInsert(f[0], f.Skip(1).Select(a => new Attribute(a.Split('=')[0], a.Substring(a.IndexOf('=') + 1))))); break;
                     case "xref": Blocks.items.Add(new Block(f[0], f[1]) { Unloaded = f.Length > 2 && f[2] == "1" }); break;

@@ -80,7 +80,7 @@ namespace IntelliCAD
             doc.Blocks.items.Add(new Block(Name, PathName));
             foreach (var line in File.ReadAllLines(PathName).Where(l => l.StartsWith("layer ")))
             {
-                var layer = line.Substring(6).Split('|')[0];
+                var layer = DocumentClass.LayerName(line.Substring(6));
                 if (layer != "0") doc.Layers.items.Add(new Layer(Name + "|" + layer));
             }
             return new ExternalReference(Name);
@@ -165,7 +165,8 @@ namespace IntelliCAD
         /// <summary>Width and height in mm, read from the media name.</summary>
         public void GetPaperSize(ref double Width, ref double Height)
         {
-            var parts = (CanonicalMediaName ?? "").Split('(', 'x', 'M').Skip(1).Take(2).ToArray();
+            var name = CanonicalMediaName ?? "";
+            var parts = name.Substring(name.IndexOf('(') + 1).Split('x', 'M').Take(2).ToArray();
             if (parts.Length < 2) { Width = 0; Height = 0; return; }
             Width = double.Parse(parts[0], CultureInfo.InvariantCulture);
             Height = double.Parse(parts[1], CultureInfo.InvariantCulture);

@@ -77,6 +77,13 @@ Public Module Make
         Return dir
     End Function
 
+    ''' <summary>Points the CAD stand-in's search path setting at new folders, one for each file.</summary>
+    Public Function SearchPath(setting As String, ParamArray files() As String) As String()
+        Dim folders = files.Select(Function(f) Path.GetDirectoryName(Drawing(Path.Combine(Folder(), f)))).ToArray()
+        Environment.SetEnvironmentVariable(setting, String.Join(";", folders))
+        Return folders
+    End Function
+
     ''' <summary>A drawing in the CAD stand-in's text form, one item a line.</summary>
     Public Function Drawing(file As String, ParamArray lines() As String) As String
         Directory.CreateDirectory(Path.GetDirectoryName(file))

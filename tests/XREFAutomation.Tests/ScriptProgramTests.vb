@@ -6,10 +6,7 @@ Imports XREF_AutomationScript
 Public Class ScriptProgramTests
     <Fact>
     Public Sub Start_lists_the_printer_configurations_and_shows_the_remembered_choices()
-        Dim a = Folder("a"), b = Folder("b")
-        IO.File.WriteAllText(Path.Combine(a, "Plot 1.pc3"), "")
-        IO.File.WriteAllText(Path.Combine(b, "IxdeRo Automation.pc3"), "")
-        Environment.SetEnvironmentVariable("ICAD_PLOTTERS", a & ";" & b)
+        Dim a = SearchPath("ICAD_PLOTTERS", "Plot 1.pc3", "IxdeRo Automation.pc3")(0), b = Folder()
         Try
             last_selected_pc3 = ""
             Using form As New frmMain

@@ -9,7 +9,7 @@ Namespace RAP
 ''' </summary>
 Public Class TransactionClass
     Shared _fs As StreamWriter
-    Shared _dwgFiles As Hashtable
+    Shared _dwgFiles As New Hashtable
     Shared _keyPlandwg As String
     Shared g_RevText As String
     Shared g_ANDRAVS As String
@@ -17,8 +17,9 @@ Public Class TransactionClass
 
     Public Shared Sub StartTrans(ByVal xlfile As String)
         ' The 14-digit timestamp gives each run started in a different second its own log file.
-        ' Append is False, so a file with the same name is overwritten.
-        _fs = New StreamWriter(g_CurrentProjectPath + "\" + "ErrorLog" + DateTime.Now.ToString("yyyyMMddHHmmss") + ".txt", False)
+        ' Append is False, so a file with the same name is overwritten. The log stays open for the
+        ' methods called after this one, and each line is written at once.
+        _fs = New StreamWriter(g_CurrentProjectPath + "\" + "ErrorLog" + DateTime.Now.ToString("yyyyMMddHHmmss") + ".txt", False) With {.AutoFlush = True}
 
         Try
             _fs.WriteLine("Excel Started, Opened Workbook")
@@ -36,7 +37,6 @@ Public Class TransactionClass
         Catch ex As Exception
             MsgBox("Error in Attach : " & ex.Message)
         End Try
-        _fs.Close()
     End Sub
 
     Private Shared Function GetPaperSizeHT() As DataTable
@@ -128,7 +128,7 @@ Public Class TransactionClass
         ' An empty path splits into one empty element, so the index below stays in range and
         ' attKeyPlandwg becomes "".
         array_keyplanpath = g_KeyPlanPath.Split("\")
-        g_ActiveModelDocument = g_ADTApplication.Documents.Add
+        g_ActiveModelDocument = g_ADTApplication.Documents.Add(g_TSFile)
         _fs.WriteLine("Created New Drawing using Template From :" & g_TSFile)
 
         Dim attCoordXref As ExternalReference
@@ -248,7 +248,7 @@ Public Class TransactionClass
         End If
 
         If Not String.IsNullOrEmpty(_keyPlandwg) Then
-            Dim _keyplanDwgFullPath As String = g_KeyPlanPath + "\" + _keyPlandwg
+            Dim _keyplanDwgFullPath As String = g_KeyPlanPath
 
             If File.Exists(_keyplanDwgFullPath) Then
                 Try
@@ -343,11 +343,11 @@ Public Class TransactionClass
     ''' contain "|", or Split("|")(1) throws.
     ''' </summary>
     Public Shared Sub CallUpdateLayers(ModelName As String, DetName As String, scf As Double)
-        Dim modelNames As String()
+        Dim modelNames As String() = ModelName.Split("_")
         Dim modelName_Prefix As String
         modelName_Prefix = modelNames(0) & "-" & modelNames(1)
 
-        Dim detNames As String()
+        Dim detNames As String() = DetName.Split("_")
         Dim detName_Prefix As String
 
         ' The last two parts are joined without a separator: parts ending "del", "1" give "del1",
@@ -471,7 +471,11 @@ Public Class TransactionClass
         ' g_DatumRevDate.
         g_Count = g_Count + 1
 
-        Dim htAttributes As Hashtable
+        ' The title block values of the workbook's Tag/Value rows, keyed by upper-case tag.
+        Dim htAttributes As New Hashtable
+        For Each row As DataRow In ExcelData.Tables(0).Rows
+            htAttributes(Convert.ToString(row("Tag")).ToUpper) = Convert.ToString(row("Value"))
+        Next
         htAttributes("SKALA") = "1:" & 1 / scalefactor
         htAttributes("HALVSKALA") = "1:" & 1 / scalefactor * 2
         htAttributes("RITN_NR") = DetName
@@ -479,8 +483,9 @@ Public Class TransactionClass
         htAttributes("PLANTXT") = ""
         htAttributes("VANTXT") = ""
 
-        Dim DET_ht As Hashtable
-        Dim DETArr As String()
+        ' The sheet's date is the date its model drawing was last saved.
+        Dim DET_ht As New Hashtable From {{ModelName, File.GetLastWriteTime(g_ModelPath + "\" + ModelName & ".dwg").ToString("yyyy-MM-dd")}}
+        Dim DETArr As String() = DetName.Split("_")
         Dim delvalue As String = DETArr(1) + " " + DETArr(2)
         htAttributes("DELTXT") = delvalue.ToUpper
 
