@@ -101,12 +101,17 @@ Public Class PlotUtilityTests
         Dim model As New PlotSetting With {.full_path = dir, .file_name = "D1.dwg", .layout_name = "MODEL", .plot_area = "window", .plot_window = "0,0;420,297",
             .plot_offset = "10,5", .scale = "3:7", .plot_style = "monochrome.ctb", .paper_size = "a3", .orientation = "portrait"}
         Dim plan As New PlotSetting With {.full_path = dir, .file_name = "D2.dwg", .layout_name = "plan", .plot_area = "extents", .center_on_page = True,
-            .scale = "1:50", .plot_style = "acad.ctb", .paper_size = "A1x2x2", .orientation = "landscape"}
+            .scale = "1:50", .plot_style = "acad.ctb", .paper_size = "A1", .orientation = "landscape"}
         Dim missing As New PlotSetting With {.full_path = dir, .file_name = "D3.dwg"}
         Using form = Dialog(dir)
             form.OnPlot_Click(New List(Of PlotSetting) From {model, plan, missing})
+            Assert.Equal("plot D2.dwg|device=IxdeRo PDF Writer;media=UserDefinedMetric (841.00 x 594.00MM);rotation=vic0degrees;area=vicExtents;window=;center=True;origin=0,0;scale=vic1_50;style=acad.ctb",
+                         IO.File.ReadAllLines(Path.Combine(dir, "PDF", "D2.pdf"))(1))
+            ' Plotted again: a paper the device lacks falls back to 1682 x 1188 mm, and the
+            ' drawing keeps one configuration of the layout's name.
             plan.fit_plot = True
             plan.plot_area = "layout"
+            plan.paper_size = "Letter"
             form.OnPlot_Click(New List(Of PlotSetting) From {plan})
         End Using
         Assert.Equal("plot D1.dwg|device=IxdeRo PDF Writer;media=UserDefinedMetric (420.00 x 297.00MM);rotation=vic90degrees;area=vicWindow;window=0,0 420,297;center=False;origin=10,5;scale=3:7;style=monochrome.ctb",
