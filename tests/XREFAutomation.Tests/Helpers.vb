@@ -7,6 +7,23 @@ Imports DocumentFormat.OpenXml.Spreadsheet
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
+''' The windowing starts on a thread that runs no test: Mono sends the quit of Application.Exit to
+''' that first thread, where it would end the dialogs of a later test.
+''' </summary>
+<CollectionDefinition("Program")>
+Public Class ProgramCollection
+    Implements ICollectionFixture(Of WindowingStarted)
+End Class
+
+Public Class WindowingStarted
+    Public Sub New()
+        Dim first As New Thread(Sub() Call New Form().Handle.ToString())
+        first.Start()
+        first.Join()
+    End Sub
+End Class
+
+''' <summary>
 ''' Answers the modal dialogs the program opens during a test, as a user would: a message box is
 ''' read and confirmed; a file or folder dialog is accepted, with the next given path typed in as
 ''' the file name.
@@ -40,6 +57,10 @@ Public Class Dialogs
 
     ''' <summary>A dialog is answered once each time it is shown.</summary>
     Private Sub Answer(f As Form)
+        If Not f.Visible Then ' seen just before it closed: it is answered when shown again
+            Hidden(f, Nothing)
+            Return
+        End If
         RemoveHandler f.VisibleChanged, AddressOf Hidden
         AddHandler f.VisibleChanged, AddressOf Hidden
         Dim text = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)

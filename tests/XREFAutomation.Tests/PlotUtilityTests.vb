@@ -4,6 +4,7 @@ Imports PlotSettingsDto
 ''' <summary>
 ''' The plot dialog (002) as a calling program opens it, and its plot run for given settings.
 ''' </summary>
+<Collection("Program")>
 Public Class PlotUtilityTests
     Private started, stopped As Integer
 

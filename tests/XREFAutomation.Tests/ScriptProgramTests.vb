@@ -3,6 +3,7 @@ Imports XREF_AutomationScript
 ''' <summary>
 ''' The script program (001) as its user works it: the main window, and the script runner.
 ''' </summary>
+<Collection("Program")>
 Public Class ScriptProgramTests
     <Fact>
     Public Sub Start_lists_the_printer_configurations_and_shows_the_remembered_choices()

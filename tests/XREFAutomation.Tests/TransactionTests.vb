@@ -3,6 +3,7 @@ Imports XREF_AutomationPlot
 ''' TransactionClass (002): the sheet drawing built from the model, construction, module and key
 ''' plan drawings, and its layers and title block.
 ''' </summary>
+<Collection("Program")>
 Public Class TransactionTests
     Private ReadOnly project As String = Folder()
     Private ReadOnly book As String
