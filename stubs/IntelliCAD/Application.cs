@@ -83,7 +83,6 @@ namespace IntelliCAD
         internal Documents(ApplicationClass app) { this.app = app; }
 
         public int Count { get { return app.documents.Count; } }
-        public Document Item(object index) { return app.documents[Convert.ToInt32(index)].Proxy; }
 
         /// <summary>Opens a drawing file; the file must exist.</summary>
         public Document Open(string FileName, bool ReadOnly = false)

@@ -25,7 +25,6 @@ namespace iutility.Tests
         {
             GblVal.AppPath = Path.Combine(temp, "app");
             Directory.CreateDirectory(GblVal.AppPath);
-            app.Documents.Add();
             lock (MessageBoxes.Shown) MessageBoxes.Shown.Clear();
         }
 
