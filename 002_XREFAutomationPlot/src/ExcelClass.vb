@@ -26,10 +26,13 @@ Public Class ExcelClass_Plugin
                 Next
                 For Each currentRow As Row In rows
                     Dim tempRow As DataRow = dt.NewRow()
-                    ' Cells go in by their order within the row, not by their column letter. A row
-                    ' must not hold more cells than the header row has columns.
-                    For i As Integer = 0 To currentRow.Descendants(Of Cell)().Count() - 1
-                        tempRow(i) = GetCellValue(spreadsheetDoc, currentRow.Descendants(Of Cell)().ElementAt(i))
+                    ' Each cell goes in the column named by its reference ("C7" is the third), as
+                    ' Excel leaves empty cells out of the file. A cell without a reference follows
+                    ' the one before it. A cell past the header row's columns throws.
+                    Dim i As Integer = -1
+                    For Each currentCell As Cell In currentRow.Descendants(Of Cell)()
+                        i = If(currentCell.CellReference Is Nothing, i + 1, GetColumnIndex(currentCell.CellReference.Value))
+                        tempRow(i) = GetCellValue(spreadsheetDoc, currentCell)
                     Next
                     dt.Rows.Add(tempRow)
                 Next
@@ -40,6 +43,15 @@ Public Class ExcelClass_Plugin
             Next
         End Using
         Return ds
+    End Function
+
+    Private Shared Function GetColumnIndex(ByVal cellReference As String) As Integer
+        Dim index As Integer = 0
+        For Each letter As Char In cellReference
+            If Not Char.IsLetter(letter) Then Exit For
+            index = index * 26 + AscW(Char.ToUpper(letter)) - AscW("A"c) + 1
+        Next
+        Return index - 1
     End Function
 
     Private Shared Function GetCellValue(ByVal document As SpreadsheetDocument, ByVal sourceCell As Cell) As String

@@ -99,8 +99,6 @@ Public Class frmPlotUtility
     ''' Only subfolders of the chosen folder that contain a Ritdef folder are plotted.
     ''' </summary>
     Private Sub OnPlot_Click(ByVal sender As Object, ByVal e As EventArgs) Handles OnPlot.Click
-        Me.Hide()
-        objStartSlider.Invoke()
         If XlPath.Text Is String.Empty Then
             MsgBox("Please provide Excel file path")
             Exit Sub
@@ -115,6 +113,8 @@ Public Class frmPlotUtility
             MessageBox.Show("Plot Style missing in ProgeCAD support path")
             Exit Sub
         End If
+        Me.Hide()
+        objStartSlider.Invoke()
         RAP.AutoCADClass.GetCADApplication14aug2022()
         ' Waits 10 seconds after getting the application before closing documents.
         Threading.Thread.Sleep(10000)
@@ -416,7 +416,6 @@ Public Class frmPlotUtility
                             ObjLayout.StandardScale = IntelliCAD.IcPlotScale.vic1_2
                         Case "1:4"
                             ObjLayout.StandardScale = IntelliCAD.IcPlotScale.vic1_4
-                        Case "1:5"
                         Case "1:8"
                             ObjLayout.StandardScale = IntelliCAD.IcPlotScale.vic1_8
                         Case "1:10"
@@ -646,7 +645,6 @@ Public Class frmPlotUtility
                                 NewPlotsetting.StandardScale = IntelliCAD.IcPlotScale.vic1_2
                             Case "1:4"
                                 NewPlotsetting.StandardScale = IntelliCAD.IcPlotScale.vic1_4
-                            Case "1:5"
                             Case "1:8"
                                 NewPlotsetting.StandardScale = IntelliCAD.IcPlotScale.vic1_8
                             Case "1:10"

@@ -72,9 +72,8 @@ namespace iutility
         /// </summary>
         public static string GetEnvironment(string v)
         {
-            // The buffer starts at the default StringBuilder capacity, and the native call writes
-            // into it. A long setting value depends on the capacity the marshaller passes.
-            StringBuilder result = new StringBuilder();
+            // The native call writes into the buffer, which has room for a setting value.
+            StringBuilder result = new StringBuilder(1024);
             if(GetRegisterkey().ToLower().Contains("r17")
                 || GetRegisterkey().ToLower().Contains("r18")
                 || GetRegisterkey().ToLower().Contains("r19")
@@ -548,9 +547,9 @@ namespace iutility
         }
 
         /// <summary>
-        /// Rebuilds PlineWidths from every PlineWidth whose Id differs from the argument, ignoring
-        /// case. Entries without an Id are dropped too, so the built-in widths vanish on the first
-        /// removal. value is unused. Any failure returns false.
+        /// Rebuilds PlineWidths from every PlineWidth but the one whose Id matches the argument,
+        /// ignoring case; entries without an Id, the built-in widths, stay. value is unused. Any
+        /// failure returns false.
         /// </summary>
         public static bool RemovePlineW(string Id, string value)
         {
@@ -562,7 +561,7 @@ namespace iutility
                 StringBuilder innerXmlList = new StringBuilder();
                 foreach (XmlNode node in nodeList)
                 {
-                    if (node.Attributes["Id"] != null && node.Attributes["Id"].Value.ToLower() != Id.ToLower())
+                    if (node.Attributes["Id"] == null || node.Attributes["Id"].Value.ToLower() != Id.ToLower())
                     {
                         innerXmlList.AppendLine(node.OuterXml);
                     }

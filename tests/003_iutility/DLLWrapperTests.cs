@@ -99,10 +99,10 @@ namespace iutility.Tests
         [Fact]
         public void SetEnvironment_GetEnvironment_UseTheHostChosenByTheRegistryKey()
         {
-            string name = "T" + Guid.NewGuid().ToString("N");
+            string name = "T" + Guid.NewGuid().ToString("N"), path = @"%APPDATA%\IxdeRo\BRAND\Support";
             File.WriteAllText(InAppPath("IxdeRoBRAND.in"), @"a$b$Software\Host\R20"); // pcad.exe
-            DLLWrapper.SetEnvironment(name, "new");
-            Assert.Equal("new", DLLWrapper.GetEnvironment(name));
+            DLLWrapper.SetEnvironment(name, path);
+            Assert.Equal(path, DLLWrapper.GetEnvironment(name));
 
             File.WriteAllText(InAppPath("IxdeRoBRAND.in"), @"a$b$Software\Host\R16"); // icad.exe
             Assert.Equal("", DLLWrapper.GetEnvironment(name));
@@ -110,7 +110,7 @@ namespace iutility.Tests
             Assert.Equal("old", DLLWrapper.GetEnvironment(name));
 
             File.WriteAllText(InAppPath("IxdeRoBRAND.in"), @"a$b$Software\Host\R20");
-            Assert.Equal("new", DLLWrapper.GetEnvironment(name));
+            Assert.Equal(path, DLLWrapper.GetEnvironment(name));
         }
 
         [Fact]
@@ -253,11 +253,11 @@ namespace iutility.Tests
         }
 
         [Fact]
-        public void RemovePlineW_KeepsTheOtherWidthsThatHaveAnId()
+        public void RemovePlineW_RemovesOnlyTheWidthWithThatId_IgnoringCase()
         {
             WriteConfig(Widths + "<PlineWidth isCustom=\"true\" Id=\"cd-2\">0.5</PlineWidth>", "");
-            Assert.True(DLLWrapper.RemovePlineW("AB-1", null));
-            Assert.Equal(new[] { "0.5" }, DLLWrapper.GetPlineWList().Select(w => w.ValueMember));
+            Assert.True(DLLWrapper.RemovePlineW("ab-1", null));
+            Assert.Equal(new[] { "0.1", "0.5" }, DLLWrapper.GetPlineWList().Select(w => w.ValueMember));
         }
 
         [Fact]

@@ -112,14 +112,17 @@ Public Module Make
         Return file
     End Function
 
-    ''' <summary>A workbook: each sheet is its name followed by its rows, cells split by "|".</summary>
+    ''' <summary>
+    ''' A workbook: each sheet is its name followed by its rows, cells split by "|". As Excel writes it,
+    ''' each cell has its reference and empty cells are left out.
+    ''' </summary>
     Public Function Workbook(file As String, ParamArray sheets()() As String) As String
         Using doc = SpreadsheetDocument.Create(file, SpreadsheetDocumentType.Workbook)
             Dim wb = doc.AddWorkbookPart()
             wb.Workbook = New Workbook(New Sheets())
             For i = 0 To sheets.Length - 1
                 Dim ws = wb.AddNewPart(Of WorksheetPart)()
-                ws.Worksheet = New Worksheet(New SheetData(sheets(i).Skip(1).Select(Function(r) New Row(r.Split("|"c).Select(Function(c) New Cell() With {.DataType = CellValues.String, .CellValue = New CellValue(c)})))))
+                ws.Worksheet = New Worksheet(New SheetData(sheets(i).Skip(1).Select(Function(r, y) New Row(r.Split("|"c).Select(Function(c, x) New Cell() With {.CellReference = ChrW(AscW("A"c) + x) & (y + 1), .DataType = CellValues.String, .CellValue = New CellValue(c)}).Where(Function(c) c.CellValue.Text <> "")))))
                 wb.Workbook.Sheets.Append(New Sheet() With {.Id = wb.GetIdOfPart(ws), .SheetId = CUInt(i + 1), .Name = sheets(i)(0)})
             Next
         End Using

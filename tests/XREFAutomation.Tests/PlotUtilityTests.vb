@@ -70,6 +70,7 @@ Public Class PlotUtilityTests
             Find(Of Button)(form, "pBrowse").PerformClick()
             Find(Of Button)(form, "OnPlot").PerformClick()
             Assert.Equal("Plot Completed Sucessfully", Find(Of Label)(form, "lblMessage").Text)
+            Assert.InRange(Find(Of Label)(form, "lblMessage").Bottom, 0, Find(Of Label)(form, "lblMessage").Parent.ClientSize.Height)
         End Using
         Assert.Equal({1, 1}, {started, stopped})
         Dim pdf = IO.File.ReadAllLines(Path.Combine(project, "A", "PDF", "Plan01.pdf"))
@@ -86,11 +87,13 @@ Public Class PlotUtilityTests
         Using form = Dialog(project), dialogs As New Dialogs(workbook)
             form.Show()
             Find(Of Button)(form, "OnPlot").PerformClick()
-            form.Show()
+            Assert.True(form.Visible)
             Find(Of Button)(form, "pBrowse").PerformClick()
             Find(Of Button)(form, "OnPlot").PerformClick()
+            Assert.True(form.Visible)
             Assert.Equal({"Please provide Excel file path", "Plot Style missing in ProgeCAD support path"}, dialogs.Messages)
         End Using
+        Assert.Equal({0, 0}, {started, stopped})
         Assert.False(Directory.Exists(Path.Combine(project, "A", "PDF")))
     End Sub
 
@@ -100,7 +103,7 @@ Public Class PlotUtilityTests
         Drawing(Path.Combine(dir, "D1.dwg"), "layout Layout1")
         Drawing(Path.Combine(dir, "D2.dwg"), "layout Layout1", "layout Plan")
         Dim model As New PlotSetting With {.full_path = dir, .file_name = "D1.dwg", .layout_name = "MODEL", .plot_area = "window", .plot_window = "0,0;420,297",
-            .plot_offset = "10,5", .scale = "3:7", .plot_style = "monochrome.ctb", .paper_size = "a3", .orientation = "portrait"}
+            .plot_offset = "10,5", .scale = "1:5", .plot_style = "monochrome.ctb", .paper_size = "a3", .orientation = "portrait"}
         Dim plan As New PlotSetting With {.full_path = dir, .file_name = "D2.dwg", .layout_name = "plan", .plot_area = "extents", .center_on_page = True,
             .scale = "1:50", .plot_style = "acad.ctb", .paper_size = "A1", .orientation = "landscape"}
         Dim missing As New PlotSetting With {.full_path = dir, .file_name = "D3.dwg"}
@@ -115,12 +118,12 @@ Public Class PlotUtilityTests
             plan.paper_size = "Letter"
             form.OnPlot_Click(New List(Of PlotSetting) From {plan})
         End Using
-        Assert.Equal("plot D1.dwg|device=IxdeRo PDF Writer;media=UserDefinedMetric (420.00 x 297.00MM);rotation=vic90degrees;area=vicWindow;window=0,0 420,297;center=False;origin=10,5;scale=3:7;style=monochrome.ctb",
+        Assert.Equal("plot D1.dwg|device=IxdeRo PDF Writer;media=UserDefinedMetric (420.00 x 297.00MM);rotation=vic90degrees;area=vicWindow;window=0,0 420,297;center=False;origin=10,5;scale=1:5;style=monochrome.ctb",
                      IO.File.ReadAllLines(Path.Combine(dir, "PDF", "D1.pdf"))(1))
         Assert.Equal("plot D2.dwg|device=IxdeRo PDF Writer;media=UserDefinedMetric (1682.00 x 1188.00MM);rotation=vic0degrees;area=vicLayout;window=;center=True;origin=0,0;scale=vicToFit;style=acad.ctb",
                      IO.File.ReadAllLines(Path.Combine(dir, "PDF", "D2.pdf"))(1))
         Assert.False(IO.File.Exists(Path.Combine(dir, "PDF", "D3.pdf")))
-        Assert.Contains("plotconfig Model|device=IxdeRo PDF Writer;media=UserDefinedMetric (420.00 x 297.00MM);rotation=vic90degrees;area=vicWindow;window=0,0 420,297;center=False;origin=10,5;scale=3:7;style=monochrome.ctb",
+        Assert.Contains("plotconfig Model|device=IxdeRo PDF Writer;media=UserDefinedMetric (420.00 x 297.00MM);rotation=vic90degrees;area=vicWindow;window=0,0 420,297;center=False;origin=10,5;scale=1:5;style=monochrome.ctb",
                         IO.File.ReadAllLines(Path.Combine(dir, "D1.dwg")))
         Assert.Equal({"plotconfig Plan|device=IxdeRo PDF Writer;media=UserDefinedMetric (1682.00 x 1188.00MM);rotation=vic0degrees;area=vicLayout;window=;center=True;origin=0,0;scale=vicToFit;style=acad.ctb"},
                      IO.File.ReadAllLines(Path.Combine(dir, "D2.dwg")).Where(Function(l) l.StartsWith("plotconfig")))

@@ -147,12 +147,17 @@ Public Class ScriptProgramTests
     End Sub
 
     <Fact>
-    Public Sub Batch_Plot_hides_the_window_and_Close_ends_it()
+    Public Sub Batch_Plot_opens_the_plot_dialog_on_the_sheets_project_folder_and_Close_ends_it()
+        Dim project = Folder("Original")
         Using form As New frmMain
             form.Show()
+            Find(Of TextBox)(form, "ModelPath").Text = Path.Combine(project, "A", "Modell")
             Find(Of Button)(form, "BatchPlot").PerformClick()
             Assert.False(form.Visible)
-            form.Show()
+            Dim plot = Application.OpenForms.OfType(Of XREF_AutomationPlot.frmPlotUtility)().Single()
+            Assert.Equal(project, Find(Of TextBox)(plot, "PlotPath").Text)
+            Find(Of Button)(plot, "OnClose").PerformClick()
+            Assert.True(form.Visible)
             Find(Of Button)(form, "OnExit").PerformClick()
             Assert.True(form.IsDisposed)
         End Using

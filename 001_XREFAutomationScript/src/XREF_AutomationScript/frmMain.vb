@@ -153,9 +153,16 @@ Public Class frmMain
 
     Private Sub BatchPlot_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BatchPlot.Click
 
-        ' Only hides this form; it is not closed.
+        ' Only hides this form; it is not closed. The plot dialog opens on the folder whose
+        ' subfolders hold the Ritdef folders of the sheets, and this form shows again when the
+        ' dialog is closed.
         Me.Hide()
-
+        Dim objPlot As XREF_AutomationPlot.frmPlotUtility = Nothing
+        objPlot = New XREF_AutomationPlot.frmPlotUtility(If(ModelPath.Text = "", "", Path.GetDirectoryName(Path.GetDirectoryName(ModelPath.Text))), XlPath.Text,
+                                                         Sub()
+                                                         End Sub, Sub() objPlot.Show())
+        AddHandler objPlot.FormClosed, Sub() Me.Show()
+        objPlot.Show()
     End Sub
 
     Private Sub BrowseKeyPlan_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BrowseKeyPlan.Click
