@@ -51,8 +51,9 @@ namespace BrameTro
         /// <summary>
         /// The install for an AutoCAD LT product, which loads no add-on modules or Lisp: the files
         /// the setup carries, the LT launcher, menu and manual go to the data folder, the .in list
-        /// names the product, and the install is registered (doRegister). Vars.installedpath
-        /// becomes the LT program folder, which the LT shortcut starts in.
+        /// names the product, the setup keeps a copy of itself there, and the install is registered
+        /// (doRegister). Vars.installedpath becomes the LT program folder, which the LT shortcut
+        /// starts in.
         /// </summary>
         internal bool copyLT(UI_Progress uiprogress, Dispatcher _dispatcher)
         {
@@ -80,6 +81,11 @@ namespace BrameTro
                 }
                 File.WriteAllText(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".in", ac[1] + "$" + ac[0] + "$" + ac[2] + Environment.NewLine);
                 if (!File.Exists(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".config")) readRes(Vars.vvsfilename + ".config", Vars.IxdeRopath, _assembly);
+                // The uninstall entry and the "Verktyg" shortcut start IxdeRopath\BrameTro.exe, a
+                // copy of the running setup, as RepairCopyfile.copy keeps it.
+                FileInfo setupCopy = new FileInfo(Vars.IxdeRopath + "\\BrameTro.exe");
+                if (System.Windows.Forms.Application.ExecutablePath.ToLower() != setupCopy.FullName.ToLower())
+                    File.Copy(System.Windows.Forms.Application.ExecutablePath, setupCopy.FullName, true);
                 UpdateProgress(uiprogress.lbl_Progress, "Writing Registry info....");
                 doRegister();
                 return true;

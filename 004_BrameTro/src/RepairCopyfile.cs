@@ -1416,6 +1416,8 @@ namespace BrameTro
                         // skipped.
                         LogBL.WriteLog("zwcad ");
                         isProgeCAD = false;
+                        // zwcad.lsp is ZWCAD's start-up Lisp file in its Support folder.
+                        startupLisp = "zwcad.lsp";
                         readResDestZW(Vars.vvsfilename + "32.zrx", Vars.IxdeRopath + "\\" + Vars.vvsfilename + "32.zrx", _assembly);
                         readResDestZW("iutility.dll", Vars.IxdeRopath + "\\iutility.dll", _assembly);
                         readResDest("brandui.exe", Vars.IxdeRopath + "\\brandui.exe", _assembly);
