@@ -49,6 +49,20 @@ namespace BrameTro
                 return false;
             }
         }
+
+        /// <summary>
+        /// Keeps a copy of the running setup as IxdeRopath\BrameTro.exe, which the uninstall entry
+        /// and the "Verktyg" shortcut start. False when the setup already runs from there, since
+        /// File.Copy cannot copy a file onto itself.
+        /// </summary>
+        protected bool copySetup()
+        {
+            FileInfo setupCopy = new FileInfo(Vars.IxdeRopath + "\\BrameTro.exe");
+            if (System.Windows.Forms.Application.ExecutablePath.ToLower() == setupCopy.FullName.ToLower())
+                return false;
+            File.Copy(System.Windows.Forms.Application.ExecutablePath, setupCopy.FullName, true);
+            return true;
+        }
     }
 
     public partial class RepairCopyfile : CopyProgress

@@ -81,11 +81,7 @@ namespace BrameTro
                 }
                 File.WriteAllText(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".in", ac[1] + "$" + ac[0] + "$" + ac[2] + Environment.NewLine);
                 if (!File.Exists(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".config")) readRes(Vars.vvsfilename + ".config", Vars.IxdeRopath, _assembly);
-                // The uninstall entry and the "Verktyg" shortcut start IxdeRopath\BrameTro.exe, a
-                // copy of the running setup, as RepairCopyfile.copy keeps it.
-                FileInfo setupCopy = new FileInfo(Vars.IxdeRopath + "\\BrameTro.exe");
-                if (System.Windows.Forms.Application.ExecutablePath.ToLower() != setupCopy.FullName.ToLower())
-                    File.Copy(System.Windows.Forms.Application.ExecutablePath, setupCopy.FullName, true);
+                copySetup();
                 UpdateProgress(uiprogress.lbl_Progress, "Writing Registry info....");
                 doRegister();
                 return true;

@@ -2096,10 +2096,8 @@ namespace BrameTro
                     // copy. Exceptions here are ignored so that the remaining steps still run.
                     try
                     {
-                        FileInfo setupCopy = new FileInfo(Vars.IxdeRopath + "\\BrameTro.exe");
-                        if (System.Windows.Forms.Application.ExecutablePath.ToLower() != setupCopy.FullName.ToLower())
+                        if (copySetup())
                         {
-                            File.Copy(System.Windows.Forms.Application.ExecutablePath, setupCopy.FullName, true);
                             readResDest("brandui.dll", Vars.IxdeRopath + "\\brandui.dll", _assembly);
                         }
                     }
