@@ -146,14 +146,14 @@ Public Class frmPlotUtility
         outputPath = RAP.PublicModule.g_ADTApplication.Preferences.Files.PrintOutputPath
         PlotStylepath = RAP.PublicModule.g_ADTApplication.Preferences.Files.PrintStylePath
 
-        ' PrintStylePath may list several folders separated by ";". The .ctb files found in all of
-        ' them fill the style list that ValidatePlotStyle checks against.
+        ' PrintStylePath may list several folders separated by ";". The .ctb files found in all
+        ' that exist fill the style list that ValidatePlotStyle checks against.
         Dim split() As String = PlotStylepath.ToString().Split(";")
 
         cmbPlotStyle.Items.Clear()
 
         For Each item As String In split
-
+            If Not Directory.Exists(item) Then Continue For
             Dim d As New DirectoryInfo(item)
             Dim Files As FileInfo() = d.GetFiles("*.ctb")
             For Each File As FileInfo In Files
@@ -174,7 +174,7 @@ Public Class frmPlotUtility
         pc3List = New List(Of String)
 
         For Each item As String In Plottypearr
-
+            If Not Directory.Exists(item) Then Continue For
             Dim d As New DirectoryInfo(item)
             Dim Files As FileInfo() = d.GetFiles("*.pc3")
             For Each File As FileInfo In Files
@@ -253,6 +253,7 @@ Public Class frmPlotUtility
     Private Sub PlotToFile20feb2023(dir As DirectoryInfo, filename As String, psetting As PlotSettingsDto.PlotSetting)
         ' Opened with append False, so each call overwrites PlotLog.txt. The writer is Shared, so
         ' only one plot run should use it at a time.
+        If _fs IsNot Nothing Then _fs.Close() ' a run stopped by an error left it open
         _fs = New StreamWriter(RAP.PublicModule.g_CurrentProjectPath & "\PlotLog.txt", False)
         Dim ProjectDirectory As String = RAP.PublicModule.g_CurrentProjectPath
         Dim ProjectPath = ProjectDirectory.Replace("\", "/")
@@ -314,15 +315,22 @@ Public Class frmPlotUtility
 
                     End If
 
+                    Dim layoutFound As Boolean = False
                     For Each objLay In RAP.PublicModule.g_ActiveModelDocument.Layouts
 
                         If (objLay.Name.ToLower = .layout_name.ToLower) Then
-
+                            layoutFound = True
                             Exit For
 
                         End If
 
                     Next
+                    ' A drawing without the named layout is reported and closed unplotted.
+                    If Not layoutFound Then
+                        MsgBox("Layout " & .layout_name & " missing in " & currentFileInfo.Name)
+                        RAP.PublicModule.g_ActiveModelDocument.Close(False)
+                        Continue For
+                    End If
 
                     RAP.PublicModule.g_ActiveModelDocument.ActiveLayout = objLay
                     RAP.PublicModule.g_ActiveModelDocument.MSpace = False
@@ -698,6 +706,7 @@ Public Class frmPlotUtility
     Private Sub PlotToFile14aug2022(dir As DirectoryInfo)
 
         ' The log is overwritten on each call, so it holds only the current folder's drawings.
+        If _fs IsNot Nothing Then _fs.Close() ' a run stopped by an error left it open
         _fs = New StreamWriter(RAP.PublicModule.g_CurrentProjectPath & "\PlotLog.txt", False)
 
         Dim Files() As String = Directory.GetFiles(dir.FullName + "\Ritdef", "*.dwg")
@@ -742,8 +751,8 @@ Public Class frmPlotUtility
 
             'Get the object of the Layout
             If RAP.PublicModule.g_ActiveModelDocument.ActiveSpace = IntelliCAD.PMSpace.vicModelSpace Then
-                RAP.PublicModule.g_ActiveModelDocument.MSpace = False
                 RAP.PublicModule.g_ActiveModelDocument.ActiveSpace = IntelliCAD.PMSpace.vicPaperSpace
+                RAP.PublicModule.g_ActiveModelDocument.MSpace = False
             End If
 
             ' This path always uses the paper-space layout, plotted to extents, centred, at 1:1.
@@ -879,7 +888,7 @@ Public Class frmPlotUtility
 
         Else
 
-            PapaerSize = Data("PaperSize")
+            PapaerSize = Convert.ToString(Data("PaperSize"))
 
         End If
 
@@ -900,7 +909,7 @@ Public Class frmPlotUtility
 
         Else
 
-            PlotStyle = Data("PlotStyle")
+            PlotStyle = Convert.ToString(Data("PlotStyle"))
 
         End If
 

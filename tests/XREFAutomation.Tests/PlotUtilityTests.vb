@@ -12,9 +12,9 @@ Public Class PlotUtilityTests
         Return New frmPlotUtility(folder, "", Sub() started += 1, Sub() stopped += 1)
     End Function
 
-    Private Shared Function Book(folder As String, style As String) As String
+    Private Shared Function Book(folder As String, style As String, ParamArray rows() As String) As String
         Return Workbook(Path.Combine(folder, "Ritningar.xlsx"), {"Basic", "Tag|Settings|Value", "FORMAT|PLAN1_DEL1=A1|"},
-                        {"Files", "Summery of file name RDF and PDF|Summery of file name|PaperSize|PlotStyle", "Plan01|PLAN1|A3|" & style})
+                        {"Files", "Summery of file name RDF and PDF|Summery of file name|PaperSize|PlotStyle", "Plan01|PLAN1|A3|" & style}.Concat(rows).ToArray())
     End Function
 
     <Fact>
@@ -63,8 +63,9 @@ Public Class PlotUtilityTests
         Dim project = Folder()
         Drawing(Path.Combine(project, "A", "Ritdef", "Plan01.dwg"), "layout Plan01")
         Drawing(Path.Combine(project, "A", "Ritdef", "Plan02.dwg"), "layout Plan02")
+        Drawing(Path.Combine(project, "A", "Ritdef", "Plan03.dwg"), "layout Plan03")
         Drawing(Path.Combine(project, "B", "Plan01.dwg"), "layout Plan01")
-        Dim workbook = Book(Folder(), "monochrome.ctb")
+        Dim workbook = Book(Folder(), "monochrome.ctb", "Plan03|PLAN3||monochrome.ctb") ' no paper size: the fallback paper
         Using form = Dialog(project), dialogs As New Dialogs(workbook)
             form.Show()
             Find(Of Button)(form, "pBrowse").PerformClick()
@@ -76,6 +77,7 @@ Public Class PlotUtilityTests
         Dim pdf = IO.File.ReadAllLines(Path.Combine(project, "A", "PDF", "Plan01.pdf"))
         Assert.Equal("plot Plan01.dwg|device=IxdeRo PDF Writer;media=UserDefinedMetric (420.00 x 297.00MM);rotation=vic0degrees;area=vicExtents;window=;center=True;origin=0,0;scale=vic1_1;style=monochrome.ctb", pdf(1))
         Assert.False(IO.File.Exists(Path.Combine(project, "A", "PDF", "Plan02.pdf")))
+        Assert.Contains("media=UserDefinedMetric (1682.00 x 1188.00MM)", IO.File.ReadAllLines(Path.Combine(project, "A", "PDF", "Plan03.pdf"))(1))
         Assert.False(Directory.Exists(Path.Combine(project, "B", "PDF")))
     End Sub
 
@@ -107,8 +109,11 @@ Public Class PlotUtilityTests
         Dim plan As New PlotSetting With {.full_path = dir, .file_name = "D2.dwg", .layout_name = "plan", .plot_area = "extents", .center_on_page = True,
             .scale = "1:50", .plot_style = "acad.ctb", .paper_size = "A1", .orientation = "landscape"}
         Dim missing As New PlotSetting With {.full_path = dir, .file_name = "D3.dwg"}
-        Using form = Dialog(dir)
-            form.OnPlot_Click(New List(Of PlotSetting) From {model, plan, missing})
+        Dim noLayout As New PlotSetting With {.full_path = dir, .file_name = Path.GetFileName(Drawing(Path.Combine(dir, "D4.dwg"), "layout Layout1")), .layout_name = "Plan",
+            .plot_area = "extents", .center_on_page = True, .scale = "1:50", .plot_style = "acad.ctb", .paper_size = "A1", .orientation = "landscape"}
+        Using form = Dialog(dir), dialogs As New Dialogs()
+            form.OnPlot_Click(New List(Of PlotSetting) From {model, plan, missing, noLayout})
+            Assert.Equal({"Layout Plan missing in D4.dwg"}, dialogs.Messages)
             Assert.Equal("plot D2.dwg|device=IxdeRo PDF Writer;media=UserDefinedMetric (841.00 x 594.00MM);rotation=vic0degrees;area=vicExtents;window=;center=True;origin=0,0;scale=vic1_50;style=acad.ctb",
                          IO.File.ReadAllLines(Path.Combine(dir, "PDF", "D2.pdf"))(1))
             ' Plotted again: a paper the device lacks falls back to 1682 x 1188 mm, and the
@@ -123,6 +128,7 @@ Public Class PlotUtilityTests
         Assert.Equal("plot D2.dwg|device=IxdeRo PDF Writer;media=UserDefinedMetric (1682.00 x 1188.00MM);rotation=vic0degrees;area=vicLayout;window=;center=True;origin=0,0;scale=vicToFit;style=acad.ctb",
                      IO.File.ReadAllLines(Path.Combine(dir, "PDF", "D2.pdf"))(1))
         Assert.False(IO.File.Exists(Path.Combine(dir, "PDF", "D3.pdf")))
+        Assert.False(IO.File.Exists(Path.Combine(dir, "PDF", "D4.pdf")))
         Assert.Contains("plotconfig Model|device=IxdeRo PDF Writer;media=UserDefinedMetric (420.00 x 297.00MM);rotation=vic90degrees;area=vicWindow;window=0,0 420,297;center=False;origin=10,5;scale=1:5;style=monochrome.ctb",
                         IO.File.ReadAllLines(Path.Combine(dir, "D1.dwg")))
         Assert.Equal({"plotconfig Plan|device=IxdeRo PDF Writer;media=UserDefinedMetric (1682.00 x 1188.00MM);rotation=vic0degrees;area=vicLayout;window=;center=True;origin=0,0;scale=vicToFit;style=acad.ctb"},

@@ -8,6 +8,7 @@ Public Class ScriptProgramTests
     <Fact>
     Public Sub Start_lists_the_printer_configurations_and_shows_the_remembered_choices()
         Dim a = SearchPath("ICAD_PLOTTERS", "Plot 1.pc3", "IxdeRo Automation.pc3")(0), b = Folder()
+        Environment.SetEnvironmentVariable("ICAD_PLOTTERS", Environment.GetEnvironmentVariable("ICAD_PLOTTERS") & ";" & Path.Combine(b, "saknas") & ";") ' a missing folder and an empty entry are passed over
         Try
             last_selected_pc3 = ""
             Using form As New frmMain
@@ -112,6 +113,10 @@ Public Class ScriptProgramTests
             For Each dwg In drawings
                 Assert.Contains("command (vl-load-com) (vl-cmdf ""_.script"" """ & script.Replace("\", "/") & """) ", IO.File.ReadAllLines(dwg))
             Next
+            Dim typed = Drawing(Path.Combine(Folder(), "typed.scr"))
+            Find(Of TextBox)(runner, "ScriptFilePath").Text = typed ' a script path typed in, not browsed to
+            Find(Of Button)(runner, "RunScript").PerformClick()
+            Assert.Contains("command (vl-load-com) (vl-cmdf ""_.script"" """ & typed.Replace("\", "/") & """) ", IO.File.ReadAllLines(drawings(0)))
             Find(Of Button)(runner, "ButtonClose").PerformClick()
             Assert.True(runner.IsDisposed)
         End Using

@@ -22,7 +22,7 @@ Public Class TransactionTests
         g_KeyPlanPath = Drawing(Path.Combine(project, "Nyckel", "Nyckelplan.dwg"),
             {"PLAN-1", "PLAN-2", "DEL1", "DEL2", "DEL1_100", "DEL2_100", "TEXT50", "TEXT100"}.Select(Function(l) "layer " & l & "|0").ToArray()).Replace("/", "\")
         book = Workbook(Path.Combine(project, "Ritningar.xlsx"),
-            {"Basic", "Tag|Settings|Value", "FORMAT|PLAN1_DEL1=A1;PLAN2_DEL2=A3|", "Projekt||Nya huset", "DOKUMENTTYP||", "DOKUMENTGRUPP||ARKITEKT", "DATUM||2026-01-05", "REV||B", "RITN_STATUS||BYGGHANDLING"},
+            {"Basic", "Tag|Settings|Value", "FORMAT|PLAN1_DEL1=A1;PLAN2_DEL2=A3|", "Projekt||Nya huset", "DOKUMENTGRUPP||ARKITEKT", "DATUM||2026-01-05", "REV||B", "RITN_STATUS||BYGGHANDLING"},
             {"Files", "Summery of file name RDF and PDF|Summery of file name|PaperSize|PlotStyle"})
         AutoCADClass.GetCADApplication()
         TransactionClass.StartTrans(book)
@@ -47,7 +47,13 @@ Public Class TransactionTests
 
     <Fact>
     Public Sub AttachDwgAndDel06No2021_builds_the_sheet_drawing_in_Ritdef_from_the_template_and_references()
-        Dim saved = IO.File.ReadAllLines(Sheet())
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture, saved As String()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("sv-SE") ' a decimal comma
+        Try
+            saved = IO.File.ReadAllLines(Sheet())
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
         Assert.Equal({"xref PLAN_1_A01|" & g_ModelPath & "\PLAN_1_A01.dwg|0", "xref K01|" & g_CoordPath & "|1",
                       "xref M01|" & g_ModulntPath & "|1", "xref Nyckelplan|" & g_KeyPlanPath & "|0"}, saved.Where(Function(l) l.StartsWith("xref ")))
         Assert.Contains("layer PLAN_1_A01|P------F2-|0", saved)
@@ -57,8 +63,16 @@ Public Class TransactionTests
         Assert.Contains("var TILEMODE=0", saved)
         Assert.Contains("command (command ""MSPACE"") ", saved)
         Assert.Contains("command (command ""zoom"" ""e"") ", saved)
-        Assert.Contains("command (command ""zoom"" """ & CStr(0.01) & "xp"") ", saved)
+        Assert.Contains("command (command ""zoom"" ""0.01xp"") ", saved)
         Assert.Contains("Created New Drawing using Template From :" & g_IniKeys("TEMPLATE_PATH") & "A1.dwg", Log())
+
+        g_CoordPath = Path.Combine(project, "Konstr", "Saknas.dwg").Replace("/", "\") ' a construction drawing that cannot be attached
+        Using dialogs As New Dialogs()
+            saved = IO.File.ReadAllLines(Sheet())
+            Assert.StartsWith("Error in Attaching Coordinates Drawing :", dialogs.Messages.Single())
+        End Using
+        Assert.Equal({"xref PLAN_1_A01", "xref M01", "xref Nyckelplan"}, saved.Where(Function(l) l.StartsWith("xref ")).Select(Function(l) l.Split("|"c)(0)))
+        Assert.Contains("Error: Unloading Xref Saknas", Log())
     End Sub
 
     Private Function FrozenAt(scale As Double) As IEnumerable(Of String)

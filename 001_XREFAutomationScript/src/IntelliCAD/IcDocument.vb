@@ -6,7 +6,7 @@ Namespace IntelliCAD
     ''' <summary>
     ''' Defines the documents Interface.
     ''' </summary>
-    <ComImport(), Reflection.DefaultMember("Item"), Guid("8011C102-7E36-11D1-BC5A-0060089608A4"), TypeLibType(TypeLibTypeFlags.FNonExtensible Or TypeLibTypeFlags.FDual)> Public Interface IIcadDocuments
+    <ComImport(), Reflection.DefaultMember("Item"), Guid("8011C102-7E36-11D1-BC5A-0060089608A4"), TypeLibType(TypeLibTypeFlags.FNonExtensible Or TypeLibTypeFlags.FDual), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)> Public Interface IIcadDocuments
         Inherits IEnumerable
         ''' <summary>
         ''' DispId -4 is the standard enumerator slot, and the marshaler wraps it so For Each over
@@ -24,7 +24,7 @@ Namespace IntelliCAD
     ''' Defines the document Interface.
     ''' </summary>
     ''' <remarks>See <see cref="Document"/></remarks>
-    <ComImport(), Guid("8011C103-7E36-11D1-BC5A-0060089608A4"), TypeLibType(TypeLibTypeFlags.FNonExtensible Or TypeLibTypeFlags.FDual)> Public Interface IIcadDocument
+    <ComImport(), Guid("8011C103-7E36-11D1-BC5A-0060089608A4"), TypeLibType(TypeLibTypeFlags.FNonExtensible Or TypeLibTypeFlags.FDual), InterfaceType(ComInterfaceType.InterfaceIsIDispatch)> Public Interface IIcadDocument
         <DispId(1610743868)> Sub Activate()
         ''' <summary>
         ''' SaveChanges defaults to True, so Close saves unless False is passed.

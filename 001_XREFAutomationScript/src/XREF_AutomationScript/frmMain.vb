@@ -50,13 +50,14 @@ Public Class frmMain
         End If
         AutoCADClass.GetCADApplication()
         ' The printer configuration search path can list several folders separated by semicolons,
-        ' and each one is scanned for .pc3 files.
+        ' and each one that exists is scanned for .pc3 files.
         Dim pc3Files As String = g_ADTApplication.Application.Preferences.Files.PrinterConfigPath
         Dim pc3Path As String() = pc3Files.ToString().Split(";".ToCharArray())
 
         cmbPC3.Items.Clear()
         Dim defaultPC3Exists As Boolean = False
         For Each Item As String In pc3Path
+            If Not Directory.Exists(Item) Then Continue For
             Dim folderPath As New DirectoryInfo(Item)
             Dim filesPC3 As FileInfo() = folderPath.GetFiles("*.pc3")
             For Each tmpItem As FileInfo In filesPC3

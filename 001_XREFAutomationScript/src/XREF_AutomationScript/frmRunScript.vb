@@ -40,7 +40,7 @@ Public Class frmRunScript
             g_ActiveModelDocument = g_ADTApplication.Documents.Open(dwgFileName, False)
             ' Any double quote in the path is escaped as \" so the LISP string stays closed, and
             ' the trailing space acts as Enter.
-            g_ActiveModelDocument.SendCommand("(vl-load-com) (vl-cmdf ""_.script"" """ & Replace(g_ScriptFilePath, """", "\""") & """) ")
+            g_ActiveModelDocument.SendCommand("(vl-load-com) (vl-cmdf ""_.script"" """ & Replace(gg_ScriptFilePath, """", "\""") & """) ")
             g_ActiveModelDocument.Save()
             g_ActiveModelDocument.Close(True)
         Next
@@ -110,7 +110,7 @@ Public Class frmRunScript
         ' Only the folder's top level is searched, and an empty or missing path throws before the
         ' application is touched.
         Dim dwgFileNames() As String = System.IO.Directory.GetFiles(ScriptPath.Text, "*.dwg")
-        g_ScriptFilePath = g_ScriptFilePath.Replace("\", "/")
+        g_ScriptFilePath = ScriptFilePath.Text.Replace("\", "/")
 
         If g_ADTApplication Is Nothing Then
             AutoCADClass.GetCADApplication()

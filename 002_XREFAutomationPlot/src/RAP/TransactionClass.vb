@@ -164,6 +164,7 @@ Public Class TransactionClass
             _fs.WriteLine("Error in Opening : " & destDir.FullName & "\" & deldwg & ".dwg")
             _fs.WriteLine(ex.Message.ToString())
             If ex.InnerException IsNot Nothing Then _fs.WriteLine(ex.InnerException.Message.ToString())
+            Exit Sub
         End Try
 
         If g_CoordPath <> "" Then
@@ -285,8 +286,8 @@ Public Class TransactionClass
 
         g_ActiveModelDocument.SendCommand("(command " & Chr(34) & "zoom" & Chr(34) & " " & Chr(34) & "e" & Chr(34) & ") ")
         ' "nxp" zooms relative to paper space units: scf 0.01 sends "0.01xp", which gives 1:100.
-        ' CStr uses the current culture's decimal separator.
-        g_ActiveModelDocument.SendCommand("(command " & Chr(34) & "zoom" & Chr(34) & " " & Chr(34) & CStr(scf) & "xp" & Chr(34) & ") ")
+        ' The number is written with a decimal point whatever the culture.
+        g_ActiveModelDocument.SendCommand("(command " & Chr(34) & "zoom" & Chr(34) & " " & Chr(34) & scf.ToString(Globalization.CultureInfo.InvariantCulture) & "xp" & Chr(34) & ") ")
 
         ' This runs after the zoom, so extents were computed with the coordinate and module
         ' drawings still loaded.
@@ -295,7 +296,7 @@ Public Class TransactionClass
                 g_ActiveModelDocument.Blocks.Item(attCoordXref.Name).Unload()
                 _fs.WriteLine("Unloaded Xref " & attCoordXref.Name)
             Catch ex As Exception
-                _fs.WriteLine("Error: Unloading Xref " & attCoordXref.Name)
+                _fs.WriteLine("Error: Unloading Xref " & attCoorddwg.Split(".")(0))
                 _fs.WriteLine("Error: Unloading Xref " & ex.Message.ToString())
             End Try
         End If
@@ -306,7 +307,7 @@ Public Class TransactionClass
                 g_ActiveModelDocument.Blocks.Item(attModuleXref.Name).Unload()
                 _fs.WriteLine("Unloaded Xref " & attModuleXref.Name)
             Catch ex As Exception
-                _fs.WriteLine("Error: Unloading Xref " & attModuleXref.Name)
+                _fs.WriteLine("Error: Unloading Xref " & attModuledwg.Split(".")(0))
                 _fs.WriteLine("Error: Unloading Xref " & ex.Message.ToString())
             End Try
         End If
@@ -489,10 +490,10 @@ Public Class TransactionClass
         Dim delvalue As String = DETArr(1) + " " + DETArr(2)
         htAttributes("DELTXT") = delvalue.ToUpper
 
-        If htAttributes("DOKUMENTTYP").Equals("") Then
+        If Convert.ToString(htAttributes("DOKUMENTTYP")) = "" Then
             htAttributes("DOKUMENTTYP") = "RITNING"
         End If
-        If htAttributes("DOKUMENTGRUPP").Equals("") Then
+        If Convert.ToString(htAttributes("DOKUMENTGRUPP")) = "" Then
             htAttributes("DOKUMENTGRUPP") = "PLANRITNING"
         End If
 
