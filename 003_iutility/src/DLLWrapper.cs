@@ -262,7 +262,7 @@ namespace iutility
 
         /// <summary>
         /// Returns null when the subkey or the value is missing, and otherwise the value's
-        /// ToString(). The opened key is never closed.
+        /// ToString(). The opened key is closed before returning.
         /// </summary>
         public static string ReadValue(RegistryKey regGroup, string subKey, string keyName)
         {
@@ -279,6 +279,10 @@ namespace iutility
             catch
             {
                 return null;
+            }
+            finally
+            {
+                tmpKey.Close();
             }
         }
 
@@ -582,8 +586,7 @@ namespace iutility
 
         /// <summary>
         /// Replaces the text of the entries whose Id matches, ignoring case, and keeps all other
-        /// entries as they are. newvalue is inserted as raw XML, so markup characters change the
-        /// structure.
+        /// entries as they are. newvalue is stored as text.
         /// </summary>
         public static bool UpdatePlineW(string Id, string newvalue)
         {
@@ -597,7 +600,7 @@ namespace iutility
                 {
                     if (node.Attributes["Id"] != null && node.Attributes["Id"].Value.ToLower() == Id.ToLower())
                     {
-                        node.InnerXml = newvalue;
+                        node.InnerText = newvalue;
                     }
                     innerXmlList.AppendLine(node.OuterXml);
                 }
@@ -615,8 +618,8 @@ namespace iutility
 
         /// <summary>
         /// Adds a custom width with a new GUID Id. Empty input and the "Redigera / tabort" menu
-        /// entry (edit / remove) are skipped. value is inserted unescaped. A missing file or a
-        /// missing PlineWidths element throws to the caller.
+        /// entry (edit / remove) are skipped. A missing file or a missing PlineWidths element
+        /// throws to the caller.
         /// </summary>
         public static void AddPlineW(string value)
         {
@@ -628,7 +631,7 @@ namespace iutility
 
             XmlNodeList nodeList = XmlD.GetElementsByTagName("PlineWidths");
             XmlNode n = nodeList[0];
-            n.InnerXml += "<PlineWidth isCustom=\"true\" Id=\"" + Guid.NewGuid().ToString() + "\" >" + value + "</PlineWidth>";
+            n.InnerXml += "<PlineWidth isCustom=\"true\" Id=\"" + Guid.NewGuid().ToString() + "\" >" + System.Security.SecurityElement.Escape(value) + "</PlineWidth>";
 
             XmlD.Save(GblVal.AppPath + "\\IxdeRoBRANDLine.config");
         }
@@ -651,8 +654,8 @@ namespace iutility
                     PlineWItem item = new PlineWItem();
                     item.DisplayMember = node.InnerXml;
                     item.ValueMember = node.InnerXml;
-                    // A node without isCustom throws here, and the built-in widths are then
-                    // added after the widths read so far.
+                    // A node without isCustom throws here, and the built-in widths then replace
+                    // the widths read so far.
                     item.IsCustom = (node.Attributes["isCustom"].Value.ToString().ToLower() == "true" ? true : false);
                     if (node.Attributes["Id"] != null)
                     {
@@ -665,6 +668,7 @@ namespace iutility
             {
                 // Used when the file is missing or invalid. This gives the built-in widths from 0
                 // to 100, all without Id, and writes nothing back to disk.
+                currentPlineWList = new List<PlineWItem>();
                 XmlDocument XmlD = new XmlDocument();
                 string PlineWd = "<configuration>"
                     + "<PlineWidths>"
@@ -766,7 +770,7 @@ namespace iutility
                     string tmpDisplayText = node.Attributes["DisplayText"].Value.ToString();
                     if (displaytext.ToLower() == tmpDisplayText.ToLower())
                     {
-                        node.InnerXml = value;
+                        node.InnerText = value;
                         // The label is rebuilt with a decimal comma, for example "2.5" gives
                         // "Texthöjd 2,5 mm". Any other label text is discarded.
                         string newDisplayText = "Texthöjd " + value.Replace(".", ",") + " mm";
@@ -786,8 +790,8 @@ namespace iutility
 
         /// <summary>
         /// Heights equal to one of the built-in values 1.8, 2.5, 3, 3.5, 5, 7 or 10 are never
-        /// added. Other values are appended as custom entries, with displaytext and value inserted
-        /// unescaped. Duplicate custom values are not checked.
+        /// added. Other values are appended as custom entries. Duplicate custom values are not
+        /// checked.
         /// </summary>
         public static void AddTextHeight(string displaytext, string value)
         {
@@ -808,7 +812,7 @@ namespace iutility
 
                 XmlNodeList nodeList = XmlD.GetElementsByTagName("TextHeights");
                 XmlNode n = nodeList[0];
-                n.InnerXml += "<TextHeight isCustom=\"true\" DisplayText=\"" + displaytext + "\">" + value + "</TextHeight>";
+                n.InnerXml += "<TextHeight isCustom=\"true\" DisplayText=\"" + System.Security.SecurityElement.Escape(displaytext) + "\">" + System.Security.SecurityElement.Escape(value) + "</TextHeight>";
 
                 XmlD.Save(GblVal.AppPath + "\\IxdeRoBRANDLine.config");
             }
@@ -843,8 +847,10 @@ namespace iutility
             }
             catch (Exception)
             {
-                // Used when the file is missing or invalid: the built-in heights follow the
+                // Used when the file is missing or invalid: the built-in heights replace the
                 // entries read before the error, and nothing is written back to disk.
+                mList = new DataMap();
+                currentHeightList = new List<HeightItem>();
                 XmlDocument XmlD = new XmlDocument();
                 string Th = "<configuration>"
                 + "<TextHeights>"

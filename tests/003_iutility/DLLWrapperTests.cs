@@ -280,11 +280,15 @@ namespace iutility.Tests
         }
 
         [Fact]
-        public void GetTexHeightList_WithoutTheFile_GivesTheBuiltInHeights()
+        public void GetTexHeightList_WithoutAValidFile_GivesTheBuiltInHeights()
         {
             var map = DLLWrapper.GetTexHeightList();
             Assert.Equal(7, map.GetKeys().Count);
             Assert.Equal("1.8", map.GetStrParam("Texthöjd 1,8 mm"));
+            Assert.Equal(7, DLLWrapper.currentHeightList.Count);
+
+            WriteConfig("", Heights + "<TextHeight DisplayText=\"Texthöjd 6 mm\">6</TextHeight>"); // no isCustom
+            Assert.Equal(7, DLLWrapper.GetTexHeightList().GetKeys().Count);
             Assert.Equal(7, DLLWrapper.currentHeightList.Count);
         }
 
