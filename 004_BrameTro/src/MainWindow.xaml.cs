@@ -1098,7 +1098,8 @@ namespace BrameTro
                     {
                         ltfile = new FileInfo(Vars.Windows + "Users\\Public\\Desktop\\" + Vars.brandfilename + "LT 1.0.0.lnk");
                     }
-                    if (ltfile.Exists)
+                    // Only a Start menu shortcut that was asked for makes the Start menu folder.
+                    if (ltfile.Exists && uifinish.chk_create_start_menu_shortcut.IsChecked.Value)
                     {
                         ltfile.CopyTo(acadshortcut.Directory.FullName + "\\" + ltfile.Name, true);
                     }
@@ -1131,8 +1132,9 @@ namespace BrameTro
         /// <summary>
         /// The executable comes from Vars.InstalledCurrentCADProductPath. A progeCAD path
         /// containing 2017–2022 or 2024 uses pcad.exe, any other progeCAD path uses icad.exe,
-        /// BricsCAD uses bricscad.exe and everything else uses acad.exe. The CAD program is not
-        /// started directly. Its quoted path is passed to IxdeRoBRAND_Startup.exe.
+        /// BricsCAD uses bricscad.exe, a ZWCAD product (by its name) uses zwcad.exe and everything
+        /// else uses acad.exe. The CAD program is not started directly. Its quoted path is passed
+        /// to IxdeRoBRAND_Startup.exe.
         /// </summary>
         public void OpenCADAapp()
         {
@@ -1150,6 +1152,10 @@ namespace BrameTro
             else if (Vars.InstalledCurrentCADProductPath.ToLower().Contains("bricscad"))
             {
                 filename = Vars.InstalledCurrentCADProductPath + "\\bricscad.exe";
+            }
+            else if (Vars.InstalledProductName.ToLower().Contains("zwcad"))
+            {
+                filename = Vars.InstalledCurrentCADProductPath + "\\zwcad.exe";
             }
             else
             {
@@ -1700,7 +1706,7 @@ namespace BrameTro
                     var version = RFunct.ReadValue(Microsoft.Win32.Registry.LocalMachine,
                    path, "Version number");
 
-                    var numbers = version.Split('.');
+                    var numbers = version?.Split('.');
                     try
                     {
                         if (Convert.ToInt32(numbers[0]) < 13)
@@ -1723,7 +1729,7 @@ namespace BrameTro
                     var version = RFunct.ReadValue(Microsoft.Win32.Registry.LocalMachine,
                    path, "Version number");
 
-                    var numbers = version.Split('.');
+                    var numbers = version?.Split('.');
                     try
                     {
                         if (Convert.ToInt32(numbers[0]) < 15)
@@ -1746,7 +1752,7 @@ namespace BrameTro
                     var version = RFunct.ReadValue(Microsoft.Win32.Registry.LocalMachine,
                     path, "Version number");
 
-                    var numbers = version.Split('.');
+                    var numbers = version?.Split('.');
                     try
                     {
                         if (Convert.ToInt32(numbers[0]) < 16)
@@ -1765,8 +1771,9 @@ namespace BrameTro
 
                 }
             }
-            // The LT edition is detected by a case-sensitive "LT" in the product name.
-            if (Convert.ToString(item[0]).Contains("LT")) IsAutoCADLT = true;
+            // The LT edition is detected by a case-sensitive "LT" in the name of the product
+            // chosen now, not of one chosen before Back.
+            IsAutoCADLT = Convert.ToString(item[0]).Contains("LT");
 
             var already_registered = false;
 
