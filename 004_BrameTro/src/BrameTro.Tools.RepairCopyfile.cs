@@ -120,7 +120,7 @@ namespace BrameTro
             try
             {
                 RegistryKey rk = Registry.CurrentUser;
-                RegistryKey sk = rk.CreateSubKey(Vars.HKEY_CURRENT_USER_SETTINGS);
+                using RegistryKey sk = rk.CreateSubKey(Vars.HKEY_CURRENT_USER_SETTINGS);
 
                 if (sk == null)
                     return true;
@@ -165,6 +165,7 @@ namespace BrameTro
                         catch (Exception)
                         {
                         }
+                        sk.Close();
                     }
 
                 }

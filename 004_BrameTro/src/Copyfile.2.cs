@@ -33,9 +33,9 @@ namespace BrameTro
                     if (Vars.IsRepairMode == InstallMode.Repair)
                     {
                         MessageBox.Show("Rpair Failed " +e1.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
-                        // This ends the whole process with exit code 0. No later file in this run
+                        // This ends the whole process with exit code 1. No later file in this run
                         // is written, and the caller's remaining steps do not run.
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -62,7 +62,7 @@ namespace BrameTro
             {
                 // If the directory in desPath does not exist, OpenWrite throws, and the catch at
                 // the end reports it like any other failure.
-                FileStream fileStreamOut = fileInfo.OpenWrite();
+                using FileStream fileStreamOut = fileInfo.OpenWrite();
 
                 // fileName must match the embedded name exactly, including case and extension.
                 // When no resource matches, this returns null. The Read below then throws, and the
@@ -111,7 +111,7 @@ namespace BrameTro
                     if (Vars.IsRepairMode == InstallMode.Repair)
                     {
                         MessageBox.Show("Rpair Failed " +e1.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -128,7 +128,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream fileStreamOut = fileInfo.OpenWrite();
+                using FileStream fileStreamOut = fileInfo.OpenWrite();
 
                 Stream fileStreamIn = curAssembly.GetManifestResourceStream("BrameTro.acad2021." + fileName);
 
@@ -165,7 +165,7 @@ namespace BrameTro
                     if (Vars.IsRepairMode == InstallMode.Repair)
                     {
                         MessageBox.Show("Rpair Failed " +e1.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -182,7 +182,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream fileStreamOut = fileInfo.OpenWrite();
+                using FileStream fileStreamOut = fileInfo.OpenWrite();
 
                 Stream fileStreamIn = curAssembly.GetManifestResourceStream("BrameTro.acad2023." + fileName);
 
@@ -219,7 +219,7 @@ namespace BrameTro
                     if (Vars.IsRepairMode == InstallMode.Repair)
                     {
                         MessageBox.Show("Rpair Failed " +e1.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -236,7 +236,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream fileStreamOut = fileInfo.OpenWrite();
+                using FileStream fileStreamOut = fileInfo.OpenWrite();
 
                 Stream fileStreamIn = curAssembly.GetManifestResourceStream("BrameTro.acad2024." + fileName);
 
@@ -273,7 +273,7 @@ namespace BrameTro
                     if (Vars.IsRepairMode == InstallMode.Repair)
                     {
                         MessageBox.Show("Rpair Failed " +e1.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -290,7 +290,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream fileStreamOut = fileInfo.OpenWrite();
+                using FileStream fileStreamOut = fileInfo.OpenWrite();
 
                 Stream fileStreamIn = curAssembly.GetManifestResourceStream("BrameTro.acad2022." + fileName);
 
@@ -327,7 +327,7 @@ namespace BrameTro
                     if (Vars.IsRepairMode == InstallMode.Repair)
                     {
                         MessageBox.Show("Rpair Failed " +e1.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -344,7 +344,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream fileStreamOut = fileInfo.OpenWrite();
+                using FileStream fileStreamOut = fileInfo.OpenWrite();
 
                 Stream fileStreamIn = curAssembly.GetManifestResourceStream("BrameTro.DHacad." + fileName);
 
@@ -381,7 +381,7 @@ namespace BrameTro
                     if (Vars.IsRepairMode == InstallMode.Repair)
                     {
                         MessageBox.Show("Rpair Failed " +e1.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -398,7 +398,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream fileStreamOut = fileInfo.OpenWrite();
+                using FileStream fileStreamOut = fileInfo.OpenWrite();
 
                 Stream fileStreamIn = curAssembly.GetManifestResourceStream("BrameTro.Class." + fileName);
 
@@ -434,7 +434,7 @@ namespace BrameTro
                     if (Vars.IsRepairMode == InstallMode.Repair)
                     {
                         MessageBox.Show("Rpair Failed " +e1.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -451,7 +451,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream fileStreamOut = fileInfo.OpenWrite();
+                using FileStream fileStreamOut = fileInfo.OpenWrite();
 
                 Stream fileStreamIn = curAssembly.GetManifestResourceStream("BrameTro.icad2017." + fileName);
 
@@ -488,7 +488,7 @@ namespace BrameTro
                     if (Vars.IsRepairMode == InstallMode.Repair)
                     {
                         MessageBox.Show("Rpair Failed " +e1.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -505,7 +505,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream fileStreamOut = fileInfo.OpenWrite();
+                using FileStream fileStreamOut = fileInfo.OpenWrite();
 
                 Stream fileStreamIn = curAssembly.GetManifestResourceStream("BrameTro.icad2018." + fileName);
 
@@ -542,7 +542,7 @@ namespace BrameTro
                     if (Vars.IsRepairMode == InstallMode.Repair)
                     {
                         MessageBox.Show("Rpair Failed " +e1.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -559,7 +559,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream fileStreamOut = fileInfo.OpenWrite();
+                using FileStream fileStreamOut = fileInfo.OpenWrite();
 
                 Stream fileStreamIn = curAssembly.GetManifestResourceStream("BrameTro.icad2019." + fileName);
 
@@ -596,7 +596,7 @@ namespace BrameTro
                     if (Vars.IsRepairMode == InstallMode.Repair)
                     {
                         MessageBox.Show("Rpair Failed " +e1.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -613,7 +613,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream fileStreamOut = fileInfo.OpenWrite();
+                using FileStream fileStreamOut = fileInfo.OpenWrite();
 
                 Stream fileStreamIn = curAssembly.GetManifestResourceStream("BrameTro.icad2020." + fileName);
 
@@ -650,7 +650,7 @@ namespace BrameTro
                     if (Vars.IsRepairMode == InstallMode.Repair)
                     {
                         MessageBox.Show("Rpair Failed " +e1.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -667,7 +667,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream fileStreamOut = fileInfo.OpenWrite();
+                using FileStream fileStreamOut = fileInfo.OpenWrite();
 
                 Stream fileStreamIn = curAssembly.GetManifestResourceStream("BrameTro.icad2021." + fileName);
 
@@ -704,7 +704,7 @@ namespace BrameTro
                     if (Vars.IsRepairMode == InstallMode.Repair)
                     {
                         MessageBox.Show("Rpair Failed " +e1.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -721,7 +721,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream fileStreamOut = fileInfo.OpenWrite();
+                using FileStream fileStreamOut = fileInfo.OpenWrite();
 
                 Stream fileStreamIn = curAssembly.GetManifestResourceStream("BrameTro.icad2022." + fileName);
 
@@ -758,7 +758,7 @@ namespace BrameTro
                     if (Vars.IsRepairMode == InstallMode.Repair)
                     {
                         MessageBox.Show("Rpair Failed " +e1.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -775,7 +775,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream fileStreamOut = fileInfo.OpenWrite();
+                using FileStream fileStreamOut = fileInfo.OpenWrite();
 
                 Stream fileStreamIn = curAssembly.GetManifestResourceStream("BrameTro.icad2024." + fileName);
 
@@ -813,7 +813,7 @@ namespace BrameTro
                     if (Vars.IsRepairMode == InstallMode.Repair)
                     {
                         MessageBox.Show("Rpair Failed " +e1.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -830,7 +830,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream fileStreamOut = fileInfo.OpenWrite();
+                using FileStream fileStreamOut = fileInfo.OpenWrite();
 
                 // Only names directly under this prefix resolve here. A name such as "Driver.x"
                 // would reach a nested resource only if fileName itself carried that folder part.
@@ -869,7 +869,7 @@ namespace BrameTro
                     if (Vars.IsRepairMode == InstallMode.Repair)
                     {
                         MessageBox.Show("Rpair Failed " +e1.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -886,7 +886,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream fileStreamOut = fileInfo.OpenWrite();
+                using FileStream fileStreamOut = fileInfo.OpenWrite();
 
                 // Files with the same name under Driver and Driver.X64 are told apart only by
                 // which of the two methods the caller picks.
@@ -925,7 +925,7 @@ namespace BrameTro
                     if (Vars.IsRepairMode == InstallMode.Repair)
                     {
                         MessageBox.Show("Rpair Failed " +e1.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -942,7 +942,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream fileStreamOut = fileInfo.OpenWrite();
+                using FileStream fileStreamOut = fileInfo.OpenWrite();
 
                 Stream fileStreamIn = curAssembly.GetManifestResourceStream("BrameTro.IxdeRoPDFWriter.Driver.X64." + fileName);
 

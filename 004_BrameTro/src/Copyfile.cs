@@ -100,12 +100,12 @@ namespace BrameTro
                 catch (IOException ex)
                 {
                     // During repair, a locked file aborts the whole setup. The process exits with
-                    // code 0 after the message, so nothing after this point runs.
+                    // code 1 after the message, so nothing after this point runs.
                     if (Vars.IsRepairMode == InstallMode.Repair)
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
 
                     }
                     else
@@ -147,7 +147,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream wFile = extDest.OpenWrite();
+                using FileStream wFile = extDest.OpenWrite();
                 // GetManifestResourceStream returns null when no resource has that exact name, and
                 // the name match is case-sensitive. The fallbacks below run only after a null
                 // result.
@@ -219,7 +219,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
 
                     }
                     else
@@ -240,7 +240,7 @@ namespace BrameTro
 
             try
             {
-                FileStream wFile = extDest.OpenWrite();
+                using FileStream wFile = extDest.OpenWrite();
                 // There is no fallback lookup. The caller must pass the full manifest resource
                 // name.
                 Stream res = curAssembly.GetManifestResourceStream(fileName);
@@ -290,7 +290,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
 
                     }
                     else
@@ -314,7 +314,7 @@ namespace BrameTro
             {
 
 
-                FileStream wFile = extDest.OpenWrite();
+                using FileStream wFile = extDest.OpenWrite();
                 // The resource folder prefix picks the product-specific copy of the file. The
                 // resource name is matched case-sensitively.
                 Stream res = curAssembly.GetManifestResourceStream("BrameTro.zwcad." + fileName);
@@ -358,7 +358,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
 
                     }
                     else
@@ -376,7 +376,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream wFile = extDest.OpenWrite();
+                using FileStream wFile = extDest.OpenWrite();
                 Stream res = curAssembly.GetManifestResourceStream("BrameTro.acad2015." + fileName);
                 byte[] arBuf = new byte[4096];
                 int intLen;
@@ -417,7 +417,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
 
                     }
                     else
@@ -435,7 +435,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream wFile = extDest.OpenWrite();
+                using FileStream wFile = extDest.OpenWrite();
                 Stream res = curAssembly.GetManifestResourceStream("BrameTro.bcad." + fileName);
                 byte[] arBuf = new byte[4096];
                 int intLen;
@@ -474,7 +474,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
 
                     }
                     else
@@ -492,7 +492,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream wFile = extDest.OpenWrite();
+                using FileStream wFile = extDest.OpenWrite();
                 Stream res = curAssembly.GetManifestResourceStream("BrameTro.bcadv17." + fileName);
                 byte[] arBuf = new byte[4096];
                 int intLen;
@@ -531,7 +531,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
 
                     }
                     else
@@ -549,7 +549,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream wFile = extDest.OpenWrite();
+                using FileStream wFile = extDest.OpenWrite();
                 Stream res = curAssembly.GetManifestResourceStream("BrameTro.bcadv18." + fileName);
                 byte[] arBuf = new byte[4096];
                 int intLen;
@@ -588,7 +588,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
 
                     }
                     else
@@ -606,7 +606,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream wFile = extDest.OpenWrite();
+                using FileStream wFile = extDest.OpenWrite();
                 Stream res = curAssembly.GetManifestResourceStream("BrameTro.bcadv19." + fileName);
                 byte[] arBuf = new byte[4096];
                 int intLen;
@@ -645,7 +645,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
 
                     }
                     else
@@ -663,7 +663,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream wFile = extDest.OpenWrite();
+                using FileStream wFile = extDest.OpenWrite();
                 Stream res = curAssembly.GetManifestResourceStream("BrameTro.bcadv20." + fileName);
                 byte[] arBuf = new byte[4096];
                 int intLen;
@@ -703,7 +703,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
 
                     }
                     else
@@ -721,7 +721,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream wFile = extDest.OpenWrite();
+                using FileStream wFile = extDest.OpenWrite();
                 Stream res = curAssembly.GetManifestResourceStream("BrameTro.bcadv21." + fileName);
                 byte[] arBuf = new byte[4096];
                 int intLen;
@@ -761,7 +761,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
 
                     }
                     else
@@ -779,7 +779,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream wFile = extDest.OpenWrite();
+                using FileStream wFile = extDest.OpenWrite();
                 Stream res = curAssembly.GetManifestResourceStream("BrameTro.bcadv22." + fileName);
                 byte[] arBuf = new byte[4096];
                 int intLen;
@@ -818,7 +818,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
 
                     }
                     else
@@ -836,7 +836,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream wFile = extDest.OpenWrite();
+                using FileStream wFile = extDest.OpenWrite();
                 Stream res = curAssembly.GetManifestResourceStream("BrameTro.bcadv23." + fileName);
                 byte[] arBuf = new byte[4096];
                 int intLen;
@@ -874,7 +874,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
 
                     }
                     else
@@ -892,7 +892,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream wFile = extDest.OpenWrite();
+                using FileStream wFile = extDest.OpenWrite();
                 Stream res = curAssembly.GetManifestResourceStream("BrameTro.bcadv24." + fileName);
                 byte[] arBuf = new byte[4096];
                 int intLen;
@@ -931,7 +931,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
 
                     }
                     else
@@ -949,7 +949,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream wFile = extDest.OpenWrite();
+                using FileStream wFile = extDest.OpenWrite();
                 Stream res = curAssembly.GetManifestResourceStream("BrameTro.acad2017." + fileName);
                 byte[] arBuf = new byte[4096];
                 int intLen;
@@ -988,7 +988,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
 
                     }
                     else
@@ -1006,7 +1006,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream wFile = extDest.OpenWrite();
+                using FileStream wFile = extDest.OpenWrite();
                 Stream res = curAssembly.GetManifestResourceStream("BrameTro.acad2018." + fileName);
                 byte[] arBuf = new byte[4096];
                 int intLen;
@@ -1041,13 +1041,13 @@ namespace BrameTro
                 }
                 catch (IOException ex)
                 {
-                    // During repair, a locked file exits the process with code 0. In the other
+                    // During repair, a locked file exits the process with code 1. In the other
                     // modes, this one file is skipped and setup continues.
                     if (Vars.IsRepairMode == InstallMode.Repair)
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
 
                     }
                     else
@@ -1065,7 +1065,7 @@ namespace BrameTro
             }
             try
             {
-                FileStream wFile = extDest.OpenWrite();
+                using FileStream wFile = extDest.OpenWrite();
                 Stream res = curAssembly.GetManifestResourceStream("BrameTro.acad2019." + fileName);
                 byte[] arBuf = new byte[4096];
                 int intLen;

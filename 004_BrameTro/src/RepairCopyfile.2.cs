@@ -48,7 +48,7 @@ namespace BrameTro
                     {
                         MessageBox.Show("Rpair Failed " + e.Message,Vars.syvetiaVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -94,7 +94,7 @@ namespace BrameTro
             {
                 // OpenWrite runs before the resource lookup. So the destination file is created
                 // even when no resource name below matches.
-                FileStream fs = fi.OpenWrite();
+                using FileStream fs = fi.OpenWrite();
                 // The "BrameTro.Brand." name is tried first, so it takes priority over both
                 // fallbacks below. Manifest resource names must match exactly, including case.
                 Stream reader = curAssembly.GetManifestResourceStream("BrameTro.Brand." + fileName);
@@ -171,7 +171,7 @@ namespace BrameTro
                     {
                         MessageBox.Show("Rpair Failed " + e.Message, Vars.syvetiaVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -191,7 +191,7 @@ namespace BrameTro
 
             try
             {
-                FileStream fs = fi.OpenWrite();
+                using FileStream fs = fi.OpenWrite();
                 // The resource is looked up by fileName exactly as given, so the caller must pass
                 // the full manifest name.
                 Stream reader = curAssembly.GetManifestResourceStream(fileName);
@@ -237,7 +237,7 @@ namespace BrameTro
                     {
                         MessageBox.Show("Rpair Failed " + e.Message, Vars.syvetiaVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -259,7 +259,7 @@ namespace BrameTro
             {
                 // The file is created before the lookup, so it exists even when the resource name
                 // does not match.
-                FileStream fs = fi.OpenWrite();
+                using FileStream fs = fi.OpenWrite();
                 Stream reader = curAssembly.GetManifestResourceStream("BrameTro.zwcad." + fileName);
                 byte[] b = new byte[4096];
                 int actual;
@@ -297,7 +297,7 @@ namespace BrameTro
                     {
                         MessageBox.Show("Rpair Failed " + e.Message, Vars.syvetiaVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -315,7 +315,7 @@ namespace BrameTro
 
             try
             {
-                FileStream fs = fi.OpenWrite();
+                using FileStream fs = fi.OpenWrite();
                 Stream reader = curAssembly.GetManifestResourceStream("BrameTro.acad2015." + fileName);
                 byte[] b = new byte[4096];
                 int actual;
@@ -353,7 +353,7 @@ namespace BrameTro
                     {
                         MessageBox.Show("Rpair Failed " + e.Message, Vars.syvetiaVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -370,7 +370,7 @@ namespace BrameTro
             }            
             try
             {
-                FileStream fs = fi.OpenWrite();
+                using FileStream fs = fi.OpenWrite();
                 Stream reader = curAssembly.GetManifestResourceStream("BrameTro.acad2017." + fileName);
                 byte[] b = new byte[4096];
                 int actual;
@@ -408,7 +408,7 @@ namespace BrameTro
                     {
                         MessageBox.Show("Rpair Failed " + e.Message, Vars.syvetiaVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -425,7 +425,7 @@ namespace BrameTro
             }            
             try
             {
-                FileStream fs = fi.OpenWrite();
+                using FileStream fs = fi.OpenWrite();
                 Stream reader = curAssembly.GetManifestResourceStream("BrameTro.acad2018." + fileName);
                 byte[] b = new byte[4096];
                 int actual;
@@ -462,7 +462,7 @@ namespace BrameTro
                     {
                         MessageBox.Show("Rpair Failed " + e.Message, Vars.syvetiaVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -480,7 +480,7 @@ namespace BrameTro
 
             try
             {
-                FileStream fs = fi.OpenWrite();
+                using FileStream fs = fi.OpenWrite();
                 Stream reader = curAssembly.GetManifestResourceStream("BrameTro.acad2019." + fileName);
                 byte[] b = new byte[4096];
                 int actual;
@@ -518,7 +518,7 @@ namespace BrameTro
                     {
                         MessageBox.Show("Rpair Failed " + e.Message, Vars.syvetiaVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -536,7 +536,7 @@ namespace BrameTro
 
 			try
 			{
-                FileStream fs = fi.OpenWrite();
+                using FileStream fs = fi.OpenWrite();
                 Stream reader = curAssembly.GetManifestResourceStream("BrameTro.acad2020." + fileName);
                 byte[] b = new byte[4096];
                 int actual;
@@ -573,7 +573,7 @@ namespace BrameTro
                     {
                         MessageBox.Show("Rpair Failed " + e.Message, Vars.syvetiaVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -591,7 +591,7 @@ namespace BrameTro
 
             try
             {
-                FileStream fs = fi.OpenWrite();
+                using FileStream fs = fi.OpenWrite();
                 Stream reader = curAssembly.GetManifestResourceStream("BrameTro.acad2021." + fileName);
                 byte[] b = new byte[4096];
                 int actual;
@@ -628,7 +628,7 @@ namespace BrameTro
                     {
                         MessageBox.Show("Rpair Failed " + e.Message, Vars.syvetiaVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -646,7 +646,7 @@ namespace BrameTro
 
             try
             {
-                FileStream fs = fi.OpenWrite();
+                using FileStream fs = fi.OpenWrite();
                 Stream reader = curAssembly.GetManifestResourceStream("BrameTro.acad2023." + fileName);
                 byte[] b = new byte[4096];
                 int actual;
@@ -683,7 +683,7 @@ namespace BrameTro
                     {
                         MessageBox.Show("Rpair Failed " + e.Message, Vars.syvetiaVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -701,7 +701,7 @@ namespace BrameTro
 
             try
             {
-                FileStream fs = fi.OpenWrite();
+                using FileStream fs = fi.OpenWrite();
                 Stream reader = curAssembly.GetManifestResourceStream("BrameTro.acad2024." + fileName);
                 byte[] b = new byte[4096];
                 int actual;
@@ -739,7 +739,7 @@ namespace BrameTro
                     {
                         MessageBox.Show("Rpair Failed " + e.Message, Vars.syvetiaVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -757,7 +757,7 @@ namespace BrameTro
 
             try
             {
-                FileStream fs = fi.OpenWrite();
+                using FileStream fs = fi.OpenWrite();
                 Stream reader = curAssembly.GetManifestResourceStream("BrameTro.acad2022." + fileName);
                 byte[] b = new byte[4096];
                 int actual;
@@ -793,7 +793,7 @@ namespace BrameTro
                     {
                         MessageBox.Show("Rpair Failed " + e.Message, Vars.syvetiaVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -811,7 +811,7 @@ namespace BrameTro
 
             try
             {
-                FileStream fs = fi.OpenWrite();
+                using FileStream fs = fi.OpenWrite();
                 Stream reader = curAssembly.GetManifestResourceStream("BrameTro.DHacad." + fileName);
                 byte[] b = new byte[4096];
                 int actual;
@@ -847,7 +847,7 @@ namespace BrameTro
                     {
                         MessageBox.Show("Rpair Failed " + e.Message, Vars.syvetiaVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -865,7 +865,7 @@ namespace BrameTro
 
             try
             {
-                FileStream fs = fi.OpenWrite();
+                using FileStream fs = fi.OpenWrite();
                 Stream reader = curAssembly.GetManifestResourceStream("BrameTro.bcad." + fileName);
                 byte[] b = new byte[4096];
                 int actual;
@@ -902,7 +902,7 @@ namespace BrameTro
                     {
                         MessageBox.Show("Rpair Failed " + e.Message, Vars.syvetiaVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -920,7 +920,7 @@ namespace BrameTro
 
             try
             {
-                FileStream fs = fi.OpenWrite();
+                using FileStream fs = fi.OpenWrite();
                 Stream reader = curAssembly.GetManifestResourceStream("BrameTro.bcadv17." + fileName);
                 byte[] b = new byte[4096];
                 int actual;
@@ -957,7 +957,7 @@ namespace BrameTro
                     {
                         MessageBox.Show("Rpair Failed " + e.Message, Vars.syvetiaVersion, MessageBoxButton.OK, MessageBoxImage.Error);
 
-                        Environment.Exit(0);
+                        Environment.Exit(1);
                     }
                     else
                     {
@@ -975,7 +975,7 @@ namespace BrameTro
 
             try
             {
-                FileStream fs = fi.OpenWrite();
+                using FileStream fs = fi.OpenWrite();
                 Stream reader = curAssembly.GetManifestResourceStream("BrameTro.bcadv18." + fileName);
                 byte[] b = new byte[4096];
                 int actual;

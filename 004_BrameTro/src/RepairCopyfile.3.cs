@@ -43,10 +43,10 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion,
                                           MessageBoxButton.OK, MessageBoxImage.Error);
-                        // Exit ends the whole setup process with exit code 0 from inside this
+                        // Exit ends the whole setup process with exit code 1 from inside this
                         // catch, so none of the later copies run. Only a delete that fails with an
                         // IOException in repair mode stops setup this way.
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
                     }
                     else
                     {
@@ -74,7 +74,7 @@ namespace BrameTro
                 // what makes the target hold only the resource bytes. Writing over a longer
                 // existing file without that delete would leave the old file's tail after the new
                 // content.
-                System.IO.FileStream output = info.OpenWrite();
+                using System.IO.FileStream output = info.OpenWrite();
 
                 // The manifest name is the default namespace, the resource folder and the file
                 // name joined by dots, and it must match case exactly. For example, fileName
@@ -133,7 +133,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion,
                                           MessageBoxButton.OK, MessageBoxImage.Error);
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
                     }
                     else
                     {
@@ -152,7 +152,7 @@ namespace BrameTro
             }
             try
             {
-                System.IO.FileStream output = info.OpenWrite();
+                using System.IO.FileStream output = info.OpenWrite();
 
                 System.IO.Stream manifestResourceStream = curAssembly.GetManifestResourceStream("BrameTro.bcadv20." + fileName);
                 byte[] buf = new byte[4096];
@@ -186,7 +186,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion,
                                           MessageBoxButton.OK, MessageBoxImage.Error);
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
                     }
                     else
                     {
@@ -205,7 +205,7 @@ namespace BrameTro
             }
             try
             {
-                System.IO.FileStream output = info.OpenWrite();
+                using System.IO.FileStream output = info.OpenWrite();
 
                 System.IO.Stream manifestResourceStream = curAssembly.GetManifestResourceStream("BrameTro.bcadv21." + fileName);
                 byte[] buf = new byte[4096];
@@ -239,7 +239,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion,
                                           MessageBoxButton.OK, MessageBoxImage.Error);
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
                     }
                     else
                     {
@@ -258,7 +258,7 @@ namespace BrameTro
             }
             try
             {
-                System.IO.FileStream output = info.OpenWrite();
+                using System.IO.FileStream output = info.OpenWrite();
 
                 System.IO.Stream manifestResourceStream = curAssembly.GetManifestResourceStream("BrameTro.bcadv22." + fileName);
                 byte[] buf = new byte[4096];
@@ -292,7 +292,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion,
                                           MessageBoxButton.OK, MessageBoxImage.Error);
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
                     }
                     else
                     {
@@ -311,7 +311,7 @@ namespace BrameTro
             }
             try
             {
-                System.IO.FileStream output = info.OpenWrite();
+                using System.IO.FileStream output = info.OpenWrite();
 
                 System.IO.Stream manifestResourceStream = curAssembly.GetManifestResourceStream("BrameTro.bcadv23." + fileName);
                 byte[] buf = new byte[4096];
@@ -345,7 +345,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion,
                                           MessageBoxButton.OK, MessageBoxImage.Error);
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
                     }
                     else
                     {
@@ -364,7 +364,7 @@ namespace BrameTro
             }
             try
             {
-                System.IO.FileStream output = info.OpenWrite();
+                using System.IO.FileStream output = info.OpenWrite();
 
                 System.IO.Stream manifestResourceStream = curAssembly.GetManifestResourceStream("BrameTro.bcadv24." + fileName);
                 byte[] buf = new byte[4096];
@@ -404,7 +404,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message + " " + ex.StackTrace, Vars.vvsdirektVersion,
                                           MessageBoxButton.OK, MessageBoxImage.Error);
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
                     }
                     else
                     {
@@ -423,7 +423,7 @@ namespace BrameTro
             }
             try
             {
-                System.IO.FileStream output = info.OpenWrite();
+                using System.IO.FileStream output = info.OpenWrite();
 
                 System.IO.Stream manifestResourceStream = curAssembly.GetManifestResourceStream("BrameTro.Class." + fileName);
 
@@ -468,7 +468,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion,
                                           MessageBoxButton.OK, MessageBoxImage.Error);
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
                     }
                     else
                     {
@@ -487,7 +487,7 @@ namespace BrameTro
             }
             try
             {
-                System.IO.FileStream output = info.OpenWrite();
+                using System.IO.FileStream output = info.OpenWrite();
                 System.IO.Stream manifestResourceStream = curAssembly.GetManifestResourceStream("BrameTro.icad2017." + fileName);
                 byte[] buf = new byte[4096];
                 int size;
@@ -525,7 +525,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion,
                                           MessageBoxButton.OK, MessageBoxImage.Error);
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
                     }
                     else
                     {
@@ -544,7 +544,7 @@ namespace BrameTro
             }
             try
             {
-                System.IO.FileStream output = info.OpenWrite();
+                using System.IO.FileStream output = info.OpenWrite();
                 System.IO.Stream manifestResourceStream = curAssembly.GetManifestResourceStream("BrameTro.icad2018." + fileName);
                 byte[] buf = new byte[4096];
                 int size;
@@ -582,7 +582,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion,
                                           MessageBoxButton.OK, MessageBoxImage.Error);
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
                     }
                     else
                     {
@@ -601,7 +601,7 @@ namespace BrameTro
             }
             try
             {
-                System.IO.FileStream output = info.OpenWrite();
+                using System.IO.FileStream output = info.OpenWrite();
                 System.IO.Stream manifestResourceStream = curAssembly.GetManifestResourceStream("BrameTro.icad2019." + fileName);
                 byte[] buf = new byte[4096];
                 int size;
@@ -640,7 +640,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion,
                                           MessageBoxButton.OK, MessageBoxImage.Error);
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
                     }
                     else
                     {
@@ -659,7 +659,7 @@ namespace BrameTro
             }
             try
             {
-                System.IO.FileStream output = info.OpenWrite();
+                using System.IO.FileStream output = info.OpenWrite();
                 System.IO.Stream manifestResourceStream = curAssembly.GetManifestResourceStream("BrameTro.icad2020." + fileName);
                 byte[] buf = new byte[4096];
                 int size;
@@ -697,7 +697,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion,
                                           MessageBoxButton.OK, MessageBoxImage.Error);
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
                     }
                     else
                     {
@@ -716,7 +716,7 @@ namespace BrameTro
             }
             try
             {
-                System.IO.FileStream output = info.OpenWrite();
+                using System.IO.FileStream output = info.OpenWrite();
                 System.IO.Stream manifestResourceStream = curAssembly.GetManifestResourceStream("BrameTro.icad2021." + fileName);
                 byte[] buf = new byte[4096];
                 int size;
@@ -755,7 +755,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion,
                                           MessageBoxButton.OK, MessageBoxImage.Error);
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
                     }
                     else
                     {
@@ -774,7 +774,7 @@ namespace BrameTro
             }
             try
             {
-                System.IO.FileStream output = info.OpenWrite();
+                using System.IO.FileStream output = info.OpenWrite();
                 System.IO.Stream manifestResourceStream = curAssembly.GetManifestResourceStream("BrameTro.icad2022." + fileName);
                 byte[] buf = new byte[4096];
                 int size;
@@ -812,7 +812,7 @@ namespace BrameTro
                     {
                         System.Windows.MessageBox.Show("Rpair Failed " + ex.Message, Vars.vvsdirektVersion,
                                           MessageBoxButton.OK, MessageBoxImage.Error);
-                        System.Environment.Exit(0);
+                        System.Environment.Exit(1);
                     }
                     else
                     {
@@ -831,7 +831,7 @@ namespace BrameTro
             }
             try
             {
-                System.IO.FileStream output = info.OpenWrite();
+                using System.IO.FileStream output = info.OpenWrite();
                 System.IO.Stream manifestResourceStream = curAssembly.GetManifestResourceStream("BrameTro.icad2024." + fileName);
                 byte[] buf = new byte[4096];
                 int size;

@@ -67,12 +67,12 @@ namespace BrameTro
                         return false;
                     }
                 }
-                // If folderControl returns false, the process exits with code 0. It does not
+                // If folderControl returns false, the process exits with code 1. It does not
                 // return to the caller and skips the outer catch.
                 if (!folderControl(Vars.IxdeRopath))
                 {
                     MessageBox.Show("Error: Unable to Create " + Vars.IxdeRopath + " Folder", Vars.vvsdirektVersion, MessageBoxButton.OK, MessageBoxImage.Asterisk);
-                    Environment.Exit(0);
+                    Environment.Exit(1);
                 }
                 BrameTro.Class.LogBL.WriteLog("Installerar...");
 
