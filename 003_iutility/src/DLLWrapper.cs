@@ -652,8 +652,8 @@ namespace iutility
                 foreach (XmlNode node in nodeList)
                 {
                     PlineWItem item = new PlineWItem();
-                    item.DisplayMember = node.InnerXml;
-                    item.ValueMember = node.InnerXml;
+                    item.DisplayMember = node.InnerText;
+                    item.ValueMember = node.InnerText;
                     // A node without isCustom throws here, and the built-in widths then replace
                     // the widths read so far.
                     item.IsCustom = (node.Attributes["isCustom"].Value.ToString().ToLower() == "true" ? true : false);
@@ -835,7 +835,7 @@ namespace iutility
                 foreach (XmlNode node in nodeList)
                 {
                     string DisplayText = node.Attributes["DisplayText"].Value.ToString();
-                    mList[DisplayText] = node.InnerXml;
+                    mList[DisplayText] = node.InnerText;
 
                     HeightItem item = new HeightItem();
                     item.DisplayMember = DisplayText;
