@@ -51,20 +51,20 @@ Public Class frmMain
         AutoCADClass.GetCADApplication()
         ' The printer configuration search path can list several folders separated by semicolons,
         ' and each one that exists is scanned for .pc3 files.
-        Dim pc3Files As String = g_ADTApplication.Application.Preferences.Files.PrinterConfigPath
-        Dim pc3Path As String() = pc3Files.ToString().Split(";".ToCharArray())
+        Dim printerConfigPath As String = g_ADTApplication.Application.Preferences.Files.PrinterConfigPath
+        Dim pc3Folders As String() = printerConfigPath.Split(";".ToCharArray())
 
         cmbPC3.Items.Clear()
         Dim defaultPC3Exists As Boolean = False
-        For Each Item As String In pc3Path
-            If Not Directory.Exists(Item) Then Continue For
-            Dim folderPath As New DirectoryInfo(Item)
-            Dim filesPC3 As FileInfo() = folderPath.GetFiles("*.pc3")
-            For Each tmpItem As FileInfo In filesPC3
-                cmbPC3.Items.Add(tmpItem.Name)
+        For Each pc3Folder As String In pc3Folders
+            If Not Directory.Exists(pc3Folder) Then Continue For
+            Dim folder As New DirectoryInfo(pc3Folder)
+            Dim filesPC3 As FileInfo() = folder.GetFiles("*.pc3")
+            For Each pc3File As FileInfo In filesPC3
+                cmbPC3.Items.Add(pc3File.Name)
                 ' Lower-cased before comparing, so the default file is found whatever its letter
                 ' case on disk.
-                If tmpItem.Name.ToLower() = "ixdero automation.pc3" Then
+                If pc3File.Name.ToLower() = "ixdero automation.pc3" Then
                     defaultPC3Exists = True
                 End If
             Next
@@ -178,8 +178,8 @@ Public Class frmMain
     Private Sub OnRunScript_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OnRunScript.Click
         ' This form is hidden rather than closed while the script runner is open.
         Me.Hide()
-        Dim objdata As New frmRunScript
-        objdata.Show()
+        Dim objRunScript As New frmRunScript
+        objRunScript.Show()
     End Sub
 
     Private Sub BrowseModulnt_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BrowseModulnt.Click
