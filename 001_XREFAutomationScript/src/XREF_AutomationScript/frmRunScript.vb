@@ -29,8 +29,8 @@ Public Class frmRunScript
         End If
     End Sub
 
-    Private Sub RunScript_Click(ByVal dwgFileNames() As String, ByVal gg_ScriptFilePath As String)
-        gg_ScriptFilePath = gg_ScriptFilePath.Replace("\", "/")
+    Private Sub RunScript_Click(ByVal dwgFileNames() As String, ByVal scriptFile As String)
+        scriptFile = scriptFile.Replace("\", "/")
 
         If g_ADTApplication Is Nothing Then
             AutoCADClass.GetCADApplication()
@@ -40,7 +40,7 @@ Public Class frmRunScript
             g_ActiveModelDocument = g_ADTApplication.Documents.Open(dwgFileName, False)
             ' Any double quote in the path is escaped as \" so the LISP string stays closed, and
             ' the trailing space acts as Enter.
-            g_ActiveModelDocument.SendCommand("(vl-load-com) (vl-cmdf ""_.script"" """ & Replace(gg_ScriptFilePath, """", "\""") & """) ")
+            g_ActiveModelDocument.SendCommand("(vl-load-com) (vl-cmdf ""_.script"" """ & Replace(scriptFile, """", "\""") & """) ")
             g_ActiveModelDocument.Save()
             g_ActiveModelDocument.Close(True)
         Next
@@ -48,10 +48,10 @@ Public Class frmRunScript
         MessageBox.Show("Script Executed successfully!")
     End Sub
 
-    Public Sub RunScript_Click_same_session(ByVal dwglist As List(Of String), ByVal gg_ScriptFilePath As String)
+    Public Sub RunScript_Click_same_session(ByVal dwglist As List(Of String), ByVal scriptFile As String)
         Dim dwgFileNames As String() = dwglist.ToArray()
 
-        g_ScriptFilePath = gg_ScriptFilePath.Replace("\", "/")
+        g_ScriptFilePath = scriptFile.Replace("\", "/")
         If g_ADTApplication Is Nothing Then
             AutoCADClass.GetCADApplication25Jan2023()
         End If
@@ -63,12 +63,12 @@ Public Class frmRunScript
         Next
     End Sub
 
-    Public Sub RunScript_Click(ByVal dwglist As List(Of String), ByVal gg_ScriptFilePath As String, ByVal progId As String)
+    Public Sub RunScript_Click(ByVal dwglist As List(Of String), ByVal scriptFile As String, ByVal progId As String)
         Dim dwgFileNames As String() = dwglist.ToArray()
 
         ' Backslashes become forward slashes because a backslash starts an escape inside a LISP
         ' string.
-        g_ScriptFilePath = gg_ScriptFilePath.Replace("\", "/")
+        g_ScriptFilePath = scriptFile.Replace("\", "/")
 
         If g_ADTApplication Is Nothing Then
             AutoCADClass.GetCADApplication27Jan2023(progId)
