@@ -88,9 +88,7 @@ Public Class frmRunScript
             ' instead of opening a dialog.
             g_ActiveModelDocument.SetVariable("filedia", 0)
             Threading.Thread.Sleep(5000)
-            Dim Str As String = ("(command ""script"" """ & Replace(Replace(g_ScriptFilePath, "\", "/"), """", "\""") & """) ")
-
-            g_ActiveModelDocument.SendCommand(Str)
+            g_ActiveModelDocument.SendCommand("(command ""script"" """ & Replace(Replace(g_ScriptFilePath, "\", "/"), """", "\""") & """) ")
             g_ActiveModelDocument.Save()
             CType(g_ActiveModelDocument, IntelliCAD.IIcadDocument).Close(True)
 
