@@ -56,10 +56,10 @@ namespace iutility
         /// </summary>
         public static int RGBtoACI(string rgb)
         {
-            string[] rgb2 = rgb.Split(',');
-            byte r = Convert.ToByte(rgb2[0]);
-            byte g = Convert.ToByte(rgb2[1]);
-            byte b = Convert.ToByte(rgb2[2]);
+            string[] rgbParts = rgb.Split(',');
+            byte r = Convert.ToByte(rgbParts[0]);
+            byte g = Convert.ToByte(rgbParts[1]);
+            byte b = Convert.ToByte(rgbParts[2]);
             return Teigha.Colors.EntityColor.LookUpAci(r, g, b);
         }
 
@@ -70,7 +70,7 @@ namespace iutility
         /// empty one, goes to the other import. GetRegisterkey reopens the file on every test, so
         /// one call can read it up to seven times.
         /// </summary>
-        public static string GetEnvironment(string v)
+        public static string GetEnvironment(string variable)
         {
             // The native call writes into the buffer, which has room for a setting value.
             StringBuilder result = new StringBuilder(1024);
@@ -85,11 +85,11 @@ namespace iutility
             {
                 // The native return code is ignored, so a missing variable comes back as whatever
                 // is left in the buffer, normally an empty string.
-                sds_getenv2017(v, result);
+                sds_getenv2017(variable, result);
             }
             else
             {
-                sds_getenv(v, result);
+                sds_getenv(variable, result);
             }
 
             return result.ToString();
@@ -99,7 +99,7 @@ namespace iutility
         /// Uses the same key test as GetEnvironment, so a read and a write always go to the same
         /// host. The return code is discarded.
         /// </summary>
-        public static void SetEnvironment(string v1, string v2)
+        public static void SetEnvironment(string variable, string value)
         {
             if (GetRegisterkey().ToLower().Contains("r17")
                 || GetRegisterkey().ToLower().Contains("r18")
@@ -110,11 +110,11 @@ namespace iutility
                 || GetRegisterkey().ToLower().Contains("r24")
                 )
             {
-                sds_setenv2017(v1, v2);
+                sds_setenv2017(variable, value);
             }
             else
             {
-                sds_setenv(v1, v2);
+                sds_setenv(variable, value);
             }
 
         }
@@ -209,14 +209,14 @@ namespace iutility
         /// </summary>
         public static void zwcad_setenv(string variable, string value)
         {
-            string ZWCadRegConfigPaRoot = @"Software\ZWSOFT\ZWCAD\2015\en-US\Settings\UserConfig\Config";
-            WriteValue(Registry.CurrentUser, ZWCadRegConfigPaRoot, variable, value);
+            string ZWCadRegConfigPath = @"Software\ZWSOFT\ZWCAD\2015\en-US\Settings\UserConfig\Config";
+            WriteValue(Registry.CurrentUser, ZWCadRegConfigPath, variable, value);
         }
 
         public static string zwcad_getenv(string variable)
         {
-            string ZWCadRegConfigPaRoot = @"Software\ZWSOFT\ZWCAD\2015\en-US\Settings\UserConfig\Config";
-            string value = ReadValue(Registry.CurrentUser, ZWCadRegConfigPaRoot, variable);
+            string ZWCadRegConfigPath = @"Software\ZWSOFT\ZWCAD\2015\en-US\Settings\UserConfig\Config";
+            string value = ReadValue(Registry.CurrentUser, ZWCadRegConfigPath, variable);
             return value;
         }
 
@@ -226,9 +226,9 @@ namespace iutility
         /// </summary>
         public static string acad_getenv(string variable)
         {
-            string ACadRegConfigPaRoot = GetRegisterkey() + @"\FixedProfile\General";
+            string ACadRegConfigPath = GetRegisterkey() + @"\FixedProfile\General";
 
-            string value = ReadValue(Registry.CurrentUser, ACadRegConfigPaRoot, variable);
+            string value = ReadValue(Registry.CurrentUser, ACadRegConfigPath, variable);
             return value;
         }
 
@@ -239,15 +239,15 @@ namespace iutility
         /// </summary>
         public static string GetRegisterkey()
         {
-            using(StreamReader r = new StreamReader(GblVal.AppPath + "\\IxdeRoBRAND.in"))
+            using(StreamReader reader = new StreamReader(GblVal.AppPath + "\\IxdeRoBRAND.in"))
             {
                 string line;
-                while ((line = r.ReadLine()) != null)
+                while ((line = reader.ReadLine()) != null)
                 {
                     try
                     {
-                        string[] splittRegkey = line.Trim().Split('$');
-                        string regkey = splittRegkey[2];
+                        string[] fields = line.Trim().Split('$');
+                        string regkey = fields[2];
                         return regkey;
                     }
                     catch (System.Exception e)
@@ -345,7 +345,7 @@ namespace iutility
         public static List<string> GetTextStyleList()
         {
             IntelliCAD.Application icadApp = ConnectToComHost(System.Diagnostics.Process.GetCurrentProcess().Id);
-            List<string> mList = new List<string>();
+            List<string> styleNames = new List<string>();
           
             IntelliCAD.TextStyles ts = icadApp.ActiveDocument.TextStyles;
             IntelliCAD.TextStyle ti = null;
@@ -355,36 +355,36 @@ namespace iutility
                 ti = ts.Item(i);
                     if (ti.Name != null && ti.Name != String.Empty)
                     {
-                        mList.Add(ti.Name);
+                        styleNames.Add(ti.Name);
                     }
             }
             // The match ignores case, so an existing "ARIAL" stops a duplicate from being added. A
             // height of 0 leaves the text height unfixed, to be asked for at placement.
-            if (mList.Where(s => s.ToLower() == "arial").ToArray().Length == 0)
+            if (styleNames.Where(s => s.ToLower() == "arial").ToArray().Length == 0)
             {
                 ti =ts.Add("Arial");
                 ti.FontFile = "arial.ttf";
                 ti.Height = 0;
-                mList.Add(ti.Name);
+                styleNames.Add(ti.Name);
             }
 
-            if (mList.Where(s => s.ToLower() == "isocp").ToArray().Length == 0)
+            if (styleNames.Where(s => s.ToLower() == "isocp").ToArray().Length == 0)
             {
                 ti = ts.Add("Isocp");
                 ti.FontFile = "isocp.shx";
                 ti.Height = 0;
-                mList.Add(ti.Name);
+                styleNames.Add(ti.Name);
             }
 
-            if (mList.Where(s => s.ToLower() == "isocp2").ToArray().Length == 0)
+            if (styleNames.Where(s => s.ToLower() == "isocp2").ToArray().Length == 0)
             {
                 ti = ts.Add("Isocp2");
                 ti.FontFile = "isocp2.shx";
                 ti.Height = 0;
-                mList.Add(ti.Name);
+                styleNames.Add(ti.Name);
             }
 
-            return mList;
+            return styleNames;
         }
 
         /// <summary>
@@ -395,7 +395,7 @@ namespace iutility
         {
             IntelliCAD.Application icadApp = ConnectToComHost(System.Diagnostics.Process.GetCurrentProcess().Id);
 
-            List<string> mList = new List<string>();
+            List<string> lineTypeNames = new List<string>();
             IntelliCAD.Linetype lt = null;
             IntelliCAD.Linetypes lts = icadApp.ActiveDocument.Linetypes;
             for (int i = 0; i < lts.Count; i++)
@@ -403,7 +403,7 @@ namespace iutility
                 lt = lts.Item(i);
                 if (lt.Name != null && lt.Name != String.Empty)
                 {
-                    mList.Add(lt.Name);
+                    lineTypeNames.Add(lt.Name);
                 }
             }
 
@@ -419,7 +419,7 @@ namespace iutility
             {
                 System.Windows.Forms.MessageBox.Show(e.Message + ' ' + e.StackTrace);
             }
-            return mList;
+            return lineTypeNames;
         }
 
         /// <summary>
@@ -541,11 +541,11 @@ namespace iutility
         /// AppDomain holds to the same COM object. Setting the parameter to null has no effect on
         /// the caller's variable.
         /// </summary>
-        public static void UnLoadIxdeRoTELE(Object icadapp)
+        public static void UnLoadIxdeRoTELE(Object comObject)
         {
-            Marshal.ReleaseComObject(icadapp);
-            Marshal.FinalReleaseComObject(icadapp);
-            icadapp = null;
+            Marshal.ReleaseComObject(comObject);
+            Marshal.FinalReleaseComObject(comObject);
+            comObject = null;
             GC.Collect();
             GC.WaitForPendingFinalizers();
         }
@@ -670,7 +670,7 @@ namespace iutility
                 // to 100, all without Id, and writes nothing back to disk.
                 currentPlineWList = new List<PlineWItem>();
                 XmlDocument XmlD = new XmlDocument();
-                string PlineWd = "<configuration>"
+                string builtInWidths = "<configuration>"
                     + "<PlineWidths>"
                         + "<PlineWidth isCustom=\"false\">0</PlineWidth>"
                         + "<PlineWidth isCustom=\"false\">0.1</PlineWidth>"
@@ -705,7 +705,7 @@ namespace iutility
 
                     + "</configuration>";
 
-                XmlD.LoadXml(PlineWd);
+                XmlD.LoadXml(builtInWidths);
                 XmlNodeList nodeList = XmlD.GetElementsByTagName("PlineWidth");
 
                 foreach (XmlNode node in nodeList)
@@ -823,9 +823,9 @@ namespace iutility
         //addning av Texthöjd listan
         public static DataMap GetTexHeightList()
         {
-            // mList is keyed by DisplayText, so a repeated label keeps the last value while
+            // heightMap is keyed by DisplayText, so a repeated label keeps the last value while
             // currentHeightList still holds both entries.
-            DataMap mList = new DataMap();
+            DataMap heightMap = new DataMap();
             currentHeightList = new List<HeightItem>();
             try
             {
@@ -834,12 +834,12 @@ namespace iutility
                 XmlNodeList nodeList = XmlD.GetElementsByTagName("TextHeight");
                 foreach (XmlNode node in nodeList)
                 {
-                    string DisplayText = node.Attributes["DisplayText"].Value.ToString();
-                    mList[DisplayText] = node.InnerText;
+                    string displayText = node.Attributes["DisplayText"].Value.ToString();
+                    heightMap[displayText] = node.InnerText;
 
                     HeightItem item = new HeightItem();
-                    item.DisplayMember = DisplayText;
-                    item.ValueMember = mList.GetStrParam(DisplayText);
+                    item.DisplayMember = displayText;
+                    item.ValueMember = heightMap.GetStrParam(displayText);
                     item.IsCustom = (node.Attributes["isCustom"].Value.ToString().ToLower() == "true" ? true : false);
                     currentHeightList.Add(item);
 
@@ -849,10 +849,10 @@ namespace iutility
             {
                 // Used when the file is missing or invalid: the built-in heights replace the
                 // entries read before the error, and nothing is written back to disk.
-                mList = new DataMap();
+                heightMap = new DataMap();
                 currentHeightList = new List<HeightItem>();
                 XmlDocument XmlD = new XmlDocument();
-                string Th = "<configuration>"
+                string builtInHeights = "<configuration>"
                 + "<TextHeights>"
                     + "<TextHeight DisplayText=\"Texthöjd 1,8 mm\">1.8</TextHeight>"
                     + "<TextHeight DisplayText=\"Texthöjd 2,5 mm\">2.5</TextHeight>"
@@ -864,16 +864,16 @@ namespace iutility
                     + "</TextHeights>"
                 + "</configuration>";
 
-                XmlD.LoadXml(Th);
+                XmlD.LoadXml(builtInHeights);
                 XmlNodeList nodeList = XmlD.GetElementsByTagName("TextHeight");
                 foreach (XmlNode node in nodeList)
                 {
-                    string DisplayText = node.Attributes["DisplayText"].Value;
-                    mList[DisplayText] = node.InnerXml;
-                    currentHeightList.Add(new HeightItem { DisplayMember = DisplayText, ValueMember = node.InnerXml });
+                    string displayText = node.Attributes["DisplayText"].Value;
+                    heightMap[displayText] = node.InnerXml;
+                    currentHeightList.Add(new HeightItem { DisplayMember = displayText, ValueMember = node.InnerXml });
                 }
             }
-            return mList;
+            return heightMap;
         }
         
     }
