@@ -216,8 +216,7 @@ namespace iutility
         public static string zwcad_getenv(string variable)
         {
             string ZWCadRegConfigPath = @"Software\ZWSOFT\ZWCAD\2015\en-US\Settings\UserConfig\Config";
-            string value = ReadValue(Registry.CurrentUser, ZWCadRegConfigPath, variable);
-            return value;
+            return ReadValue(Registry.CurrentUser, ZWCadRegConfigPath, variable);
         }
 
         /// <summary>
@@ -228,8 +227,7 @@ namespace iutility
         {
             string ACadRegConfigPath = GetRegisterkey() + @"\FixedProfile\General";
 
-            string value = ReadValue(Registry.CurrentUser, ACadRegConfigPath, variable);
-            return value;
+            return ReadValue(Registry.CurrentUser, ACadRegConfigPath, variable);
         }
 
         /// <summary>
@@ -247,8 +245,7 @@ namespace iutility
                     try
                     {
                         string[] fields = line.Trim().Split('$');
-                        string regkey = fields[2];
-                        return regkey;
+                        return fields[2];
                     }
                     catch (System.Exception e)
                     {
@@ -656,10 +653,10 @@ namespace iutility
                     item.ValueMember = node.InnerText;
                     // A node without isCustom throws here, and the built-in widths then replace
                     // the widths read so far.
-                    item.IsCustom = (node.Attributes["isCustom"].Value.ToString().ToLower() == "true" ? true : false);
+                    item.IsCustom = node.Attributes["isCustom"].Value.ToLower() == "true";
                     if (node.Attributes["Id"] != null)
                     {
-                        item.Id = node.Attributes["Id"].Value.ToString().ToLower();
+                        item.Id = node.Attributes["Id"].Value.ToLower();
                     }
                     currentPlineWList.Add(item);
                 }
@@ -713,10 +710,10 @@ namespace iutility
                     PlineWItem item = new PlineWItem();
                     item.DisplayMember = node.InnerXml;
                     item.ValueMember = node.InnerXml;
-                    item.IsCustom = (node.Attributes["isCustom"].Value.ToString().ToLower() == "true" ? true : false);
+                    item.IsCustom = node.Attributes["isCustom"].Value.ToLower() == "true";
                     if (node.Attributes["Id"] != null)
                     {
-                        item.Id = node.Attributes["Id"].Value.ToString().ToLower();
+                        item.Id = node.Attributes["Id"].Value.ToLower();
                     }
                     currentPlineWList.Add(item);
                 }
@@ -739,7 +736,7 @@ namespace iutility
                 StringBuilder innerXmlList = new StringBuilder();
                 foreach (XmlNode node in nodeList)
                 {
-                    string tmpDisplayText = node.Attributes["DisplayText"].Value.ToString();
+                    string tmpDisplayText = node.Attributes["DisplayText"].Value;
                     if (displaytext.ToLower() != tmpDisplayText.ToLower())
                     {
                         innerXmlList.AppendLine(node.OuterXml);
@@ -767,7 +764,7 @@ namespace iutility
                 StringBuilder innerXmlList = new StringBuilder();
                 foreach (XmlNode node in nodeList)
                 {
-                    string tmpDisplayText = node.Attributes["DisplayText"].Value.ToString();
+                    string tmpDisplayText = node.Attributes["DisplayText"].Value;
                     if (displaytext.ToLower() == tmpDisplayText.ToLower())
                     {
                         node.InnerText = value;
@@ -834,13 +831,13 @@ namespace iutility
                 XmlNodeList nodeList = XmlD.GetElementsByTagName("TextHeight");
                 foreach (XmlNode node in nodeList)
                 {
-                    string displayText = node.Attributes["DisplayText"].Value.ToString();
+                    string displayText = node.Attributes["DisplayText"].Value;
                     heightMap[displayText] = node.InnerText;
 
                     HeightItem item = new HeightItem();
                     item.DisplayMember = displayText;
                     item.ValueMember = heightMap.GetStrParam(displayText);
-                    item.IsCustom = (node.Attributes["isCustom"].Value.ToString().ToLower() == "true" ? true : false);
+                    item.IsCustom = node.Attributes["isCustom"].Value.ToLower() == "true";
                     currentHeightList.Add(item);
 
                 }
