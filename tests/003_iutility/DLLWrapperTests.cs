@@ -74,7 +74,7 @@ namespace iutility.Tests
         }
 
         [Fact]
-        public void Jobs_WithoutAHostInThisProcess_Fail()
+        public void Calls_WithoutAHostInThisProcess_Fail()
         {
             app.Quit();
             Assert.Throws<NullReferenceException>(() => DLLWrapper.RunCommand("(princ) "));
