@@ -11,9 +11,9 @@ Public Class TransactionClass
     Shared _fs As StreamWriter
     Shared _dwgFiles As New Hashtable
     Shared _keyPlandwg As String
-    Shared g_RevText As String
-    Shared g_ANDRAVS As String
-    Shared g_Count As Integer = 0
+    Shared _revText As String
+    Shared _andravs As String
+    Shared _callCount As Integer = 0
 
     Public Shared Sub StartTrans(ByVal xlfile As String)
         ' The 14-digit timestamp gives each run started in a different second its own log file.
@@ -26,9 +26,7 @@ Public Class TransactionClass
             ' ExcelData filled here is read by GetPaperSizeHT and CallUpdateAttribute23Jul2022
             ' through the "Tag" column of its first table. If reading fails, ExcelData keeps
             ' whatever it held before.
-            Dim tmpDS As DataSet = ExcelClass_Plugin.ReadAsDataTable(xlfile)
-            ExcelData = tmpDS
-            Dim ee As String = ""
+            ExcelData = ExcelClass_Plugin.ReadAsDataTable(xlfile)
         Catch ex As Exception
             MsgBox(ex.Message)
             _fs.WriteLine("Error in opening excel and excel workbook")
@@ -40,13 +38,12 @@ Public Class TransactionClass
     End Sub
 
     Private Shared Function GetPaperSizeHT() As DataTable
-        Dim plansize As String = "A1x2x2"
         ' Requires a row whose Tag is FORMAT, in any letter case. Without one, formatDR is Nothing
         ' and the next line throws.
         Dim formatDR As DataRow = (From row As DataRow In ExcelData.Tables(0).Rows
                                   Where Convert.ToString(row("Tag")).ToUpper = "FORMAT").FirstOrDefault
 
-        Dim formatDT As String = formatDR("Settings")
+        Dim formatSettings As String = formatDR("Settings")
         PaperSizeDT = New DataTable
         PaperSizeDT.Columns.Add("plan_name")
         PaperSizeDT.Columns.Add("dwg_name")
@@ -55,7 +52,7 @@ Public Class TransactionClass
         ' gives the rows (PLAN1, DEL1, A1) and (PLAN2, DEL2, A3). Only the part after the first
         ' "_" is kept, so "A_B_C=X" yields dwg_name "B". An entry without "_" or "=", including
         ' the empty one left by a trailing ";", throws.
-        Dim paperList = formatDT.Split(";")
+        Dim paperList = formatSettings.Split(";")
         For Each paperSize As String In paperList
             Dim paper = paperSize.Split("=")
             Dim planName As String = paper(0).Split("_")(0)
@@ -105,7 +102,7 @@ Public Class TransactionClass
         ' Every document except the active one is closed without saving.
         CloseAllDocuments()
         _fs.WriteLine("closed all the drawings :")
-        Dim g_TSFile As String = g_IniKeys("TEMPLATE_PATH") & tFile
+        Dim templateFile As String = g_IniKeys("TEMPLATE_PATH") & tFile
         Dim array_coordpath As String()
 
         If g_CoordPath <> "" Then
@@ -128,8 +125,8 @@ Public Class TransactionClass
         ' An empty path splits into one empty element, so the index below stays in range and
         ' attKeyPlandwg becomes "".
         array_keyplanpath = g_KeyPlanPath.Split("\")
-        g_ActiveModelDocument = g_ADTApplication.Documents.Add(g_TSFile)
-        _fs.WriteLine("Created New Drawing using Template From :" & g_TSFile)
+        g_ActiveModelDocument = g_ADTApplication.Documents.Add(templateFile)
+        _fs.WriteLine("Created New Drawing using Template From :" & templateFile)
 
         Dim attCoordXref As ExternalReference
         Dim attModuleXref As ExternalReference
@@ -468,9 +465,9 @@ Public Class TransactionClass
 
         Dim strCreateList As String = "(list "
 
-        ' g_Count counts calls for the whole process. Only the first call stores DATUM into
+        ' _callCount counts calls for the whole process. Only the first call stores DATUM into
         ' g_DatumRevDate.
-        g_Count = g_Count + 1
+        _callCount = _callCount + 1
 
         ' The title block values of the workbook's Tag/Value rows, keyed by upper-case tag.
         Dim htAttributes As New Hashtable
@@ -485,9 +482,9 @@ Public Class TransactionClass
         htAttributes("VANTXT") = ""
 
         ' The sheet's date is the date its model drawing was last saved.
-        Dim DET_ht As New Hashtable From {{ModelName, File.GetLastWriteTime(g_ModelPath + "\" + ModelName & ".dwg").ToString("yyyy-MM-dd")}}
-        Dim DETArr As String() = DetName.Split("_")
-        Dim delvalue As String = DETArr(1) + " " + DETArr(2)
+        Dim modelSaveDates As New Hashtable From {{ModelName, File.GetLastWriteTime(g_ModelPath + "\" + ModelName & ".dwg").ToString("yyyy-MM-dd")}}
+        Dim detNameParts As String() = DetName.Split("_")
+        Dim delvalue As String = detNameParts(1) + " " + detNameParts(2)
         htAttributes("DELTXT") = delvalue.ToUpper
 
         If Convert.ToString(htAttributes("DOKUMENTTYP")) = "" Then
@@ -497,13 +494,13 @@ Public Class TransactionClass
             htAttributes("DOKUMENTGRUPP") = "PLANRITNING"
         End If
 
-        If g_Count = 1 Then
+        If _callCount = 1 Then
             g_DatumRevDate = htAttributes("DATUM")
         End If
         ' These values are stored for CallUpdateAttributeRev, which must run after this method.
-        g_RevText = htAttributes("REV")
-        g_ANDRAVS = htAttributes("RITN_STATUS")
-        htAttributes("DATUM") = DET_ht(ModelName)
+        _revText = htAttributes("REV")
+        _andravs = htAttributes("RITN_STATUS")
+        htAttributes("DATUM") = modelSaveDates(ModelName)
 
         Dim path As String = g_CurrentProjectPath.Replace("\", "/")
         ' Backslashes become forward slashes because backslash is the escape character inside LISP
@@ -534,8 +531,8 @@ Public Class TransactionClass
         g_ActiveModelDocument.SendCommand("(setq attvallst(list)) ")
         g_ActiveModelDocument.SendCommand("(updateAttribute " & Chr(34) & "LSU_REV_" & Chr(34) & ") ")
         g_ActiveModelDocument.SendCommand("(updateAttribute " & strCreateList & Chr(34) & "ANDRDAT" & Chr(34) & " " & Chr(34) & g_DatumRevDate & Chr(34) & ")) ")
-        g_ActiveModelDocument.SendCommand("(updateAttribute " & strCreateList & Chr(34) & "ANDRBET" & Chr(34) & " " & Chr(34) & g_RevText & Chr(34) & ")) ")
-        g_ActiveModelDocument.SendCommand("(updateAttribute " & strCreateList & Chr(34) & "ANDRAVS" & Chr(34) & " " & Chr(34) & g_ANDRAVS & Chr(34) & ")) ")
+        g_ActiveModelDocument.SendCommand("(updateAttribute " & strCreateList & Chr(34) & "ANDRBET" & Chr(34) & " " & Chr(34) & _revText & Chr(34) & ")) ")
+        g_ActiveModelDocument.SendCommand("(updateAttribute " & strCreateList & Chr(34) & "ANDRAVS" & Chr(34) & " " & Chr(34) & _andravs & Chr(34) & ")) ")
         g_ActiveModelDocument.SendCommand("(updateAttribute " & strCreateList & Chr(34) & "ANDRSIGN" & Chr(34) & " " & Chr(34) & "MI2" & Chr(34) & ")) ")
 
         g_ActiveModelDocument.SendCommand("(updateAttribute1) ")
