@@ -16,7 +16,7 @@ Public Class frmPlotUtility
     Private pc3List As List(Of String)
     Public Delegate Sub delStartSlider()
     Public Delegate Sub delStopSlider()
-    Public Sub New(ByVal srcPath As String, ByVal _excelpath As String, ByVal del1 As delStartSlider, ByVal del2 As delStopSlider)
+    Public Sub New(ByVal srcPath As String, ByVal _excelpath As String, ByVal startSlider As delStartSlider, ByVal stopSlider As delStopSlider)
         ' This call is required by the designer.
         InitializeComponent()
 
@@ -26,8 +26,8 @@ Public Class frmPlotUtility
         PlotPath.Text = InitialPath
         PlotDestPath.Text() = InitialPath
         ExcelPath = _excelpath
-        Me.objStartSlider = del1
-        Me.objStopSlider = del2
+        Me.objStartSlider = startSlider
+        Me.objStopSlider = stopSlider
     End Sub
 
     ''' <summary>
@@ -44,17 +44,17 @@ Public Class frmPlotUtility
         ' and fills w and h. When nothing matches it returns an empty string and leaves w and h
         ' unchanged.
         Dim objPlotSet As IntelliCAD.PlotConfiguration
-        Dim fnd As Boolean
+        Dim found As Boolean
         Dim _acadDoc As IntelliCAD.Document = acadDoc
 
         For Each objPlotSet In _acadDoc.PlotConfigurations
             If objPlotSet.Name.ToLower = psetting.ToLower Then
-                fnd = True
+                found = True
                 Exit For
             End If
         Next
 
-        If fnd Then
+        If found Then
             objPlotSet.GetPaperSize(w, h)
             Return objPlotSet.GetLocaleMediaName(objPlotSet.CanonicalMediaName)
         Else
@@ -75,16 +75,16 @@ Public Class frmPlotUtility
         RAP.PublicModule.LoadVariables()
         RAP.PublicModule.g_plotConfigFile = "IxdeRo PDF Writer"
 
-        For Each _setting In settings
+        For Each setting In settings
 
             ' Drawings whose file does not exist are skipped with no message.
-            Dim filePath = _setting.full_path + "/" + _setting.file_name
+            Dim filePath = setting.full_path + "/" + setting.file_name
 
             If Not IO.File.Exists(filePath) Then
                 Continue For
             End If
 
-            PlotToFile20feb2023(New IO.DirectoryInfo(_setting.full_path), _setting.file_name, _setting)
+            PlotToFile20feb2023(New IO.DirectoryInfo(setting.full_path), setting.file_name, setting)
         Next
 
         RAP.TransactionClass.CloseAllDocuments15aug2022()
@@ -148,17 +148,17 @@ Public Class frmPlotUtility
 
         ' PrintStylePath may list several folders separated by ";". The .ctb files found in all
         ' that exist fill the style list that ValidatePlotStyle checks against.
-        Dim split() As String = PlotStylepath.ToString().Split(";")
+        Dim stylePaths() As String = PlotStylepath.Split(";")
 
         cmbPlotStyle.Items.Clear()
 
-        For Each item As String In split
+        For Each item As String In stylePaths
             If Not Directory.Exists(item) Then Continue For
-            Dim d As New DirectoryInfo(item)
-            Dim Files As FileInfo() = d.GetFiles("*.ctb")
-            For Each File As FileInfo In Files
-                RAP.PublicModule.g_Current_ctb.Add(File.Name)
-                cmbPlotStyle.Items.Add(File.Name)
+            Dim folder As New DirectoryInfo(item)
+            Dim ctbFiles As FileInfo() = folder.GetFiles("*.ctb")
+            For Each ctbFile As FileInfo In ctbFiles
+                RAP.PublicModule.g_Current_ctb.Add(ctbFile.Name)
+                cmbPlotStyle.Items.Add(ctbFile.Name)
             Next
 
         Next
@@ -167,18 +167,18 @@ Public Class frmPlotUtility
         cmbPlotStyle.SelectedIndex = 0
 
 
-        Dim Plottypearr() As String = RAP.PublicModule.g_ADTApplication.ActiveDocument.GetVariable("PLOTTERPATH").ToString().Split(";")
+        Dim plotterPaths() As String = RAP.PublicModule.g_ADTApplication.ActiveDocument.GetVariable("PLOTTERPATH").ToString().Split(";")
 
         PlotType.Items.Clear()
 
         pc3List = New List(Of String)
 
-        For Each item As String In Plottypearr
+        For Each item As String In plotterPaths
             If Not Directory.Exists(item) Then Continue For
-            Dim d As New DirectoryInfo(item)
-            Dim Files As FileInfo() = d.GetFiles("*.pc3")
-            For Each File As FileInfo In Files
-                pc3List.Add(File.Name)
+            Dim folder As New DirectoryInfo(item)
+            Dim pc3Files As FileInfo() = folder.GetFiles("*.pc3")
+            For Each pc3File As FileInfo In pc3Files
+                pc3List.Add(pc3File.Name)
             Next
 
         Next
@@ -217,31 +217,29 @@ Public Class frmPlotUtility
     End Sub
     Private Shared Function GetPaperSizeHT() As DataTable
 
-        Dim Format = "A1x2x2"
+        Dim formatRows = From r In RAP.PublicModule.ExcelData.Tables(0).Rows.Cast(Of DataRow)
+                         Where Convert.ToString(r.Item("Tag")).ToUpper = "FORMAT"
+                         Select r
 
-        Dim Q = From r In RAP.PublicModule.ExcelData.Tables(0).Rows.Cast(Of DataRow)
-                Where Convert.ToString(r.Item("Tag")).ToUpper = "FORMAT"
-                Select r
-
-        Dim QR = Q.FirstOrDefault()
-        Dim Strval = CStr(QR("Settings"))
+        Dim formatRow = formatRows.FirstOrDefault()
+        Dim formatSettings = CStr(formatRow("Settings"))
 
         RAP.PublicModule.PaperSizeDT = New DataTable
         RAP.PublicModule.PaperSizeDT.Columns.Add("plan_name")
         RAP.PublicModule.PaperSizeDT.Columns.Add("dwg_name")
         RAP.PublicModule.PaperSizeDT.Columns.Add("paper_size")
-        Dim Sarr = Strval.Split(";")
+        Dim entries = formatSettings.Split(";")
 
-        For Each s In Sarr
+        For Each entry In entries
 
-            Dim tempval1 = s.Split("=")(0)
-            Dim Name As String = tempval1.Split("_")(0)
-            Dim DwgName As String = tempval1.Split("_")(1)
+            Dim planAndDwg = entry.Split("=")(0)
+            Dim planName As String = planAndDwg.Split("_")(0)
+            Dim DwgName As String = planAndDwg.Split("_")(1)
 
             Dim row = RAP.PublicModule.PaperSizeDT.NewRow()
-            row("plan_name") = Name
+            row("plan_name") = planName
             row("dwg_name") = DwgName
-            row("paper_size") = s.Split("=")(1)
+            row("paper_size") = entry.Split("=")(1)
             RAP.PublicModule.PaperSizeDT.Rows.Add(row)
 
         Next
@@ -250,14 +248,12 @@ Public Class frmPlotUtility
 
     End Function
 
-    Private Sub PlotToFile20feb2023(dir As DirectoryInfo, filename As String, psetting As PlotSettingsDto.PlotSetting)
+    Private Sub PlotToFile20feb2023(dir As DirectoryInfo, filename As String, setting As PlotSettingsDto.PlotSetting)
         ' Opened with append False, so each call overwrites PlotLog.txt. The writer is Shared, so
         ' only one plot run should use it at a time.
         If _fs IsNot Nothing Then _fs.Close() ' a run stopped by an error left it open
         _fs = New StreamWriter(RAP.PublicModule.g_CurrentProjectPath & "\PlotLog.txt", False)
-        Dim ProjectDirectory As String = RAP.PublicModule.g_CurrentProjectPath
-        Dim ProjectPath = ProjectDirectory.Replace("\", "/")
-        Dim pdfFileName, PaperName As String
+        Dim pdfFileName, drawingName As String
         Dim strMediaName As String
 
 
@@ -270,7 +266,6 @@ Public Class frmPlotUtility
         For Each CurrentFile In {dir.FullName + "/" + filename}
 
             Dim currentFileInfo As New FileInfo(CurrentFile)
-            Dim setting = psetting
 
             If setting Is Nothing Then
                 Continue For
@@ -280,7 +275,7 @@ Public Class frmPlotUtility
             RAP.PublicModule.g_ActiveModelDocument = RAP.PublicModule.g_ADTApplication2.Documents.Open(CurrentFile, False)
             ' The last four characters are removed from the document name. Example: "Plan01.dwg"
             ' gives "Plan01".
-            PaperName = RAP.PublicModule.g_ActiveModelDocument.Name.Substring(0, (RAP.PublicModule.g_ActiveModelDocument.Name.Length - 4))
+            drawingName = RAP.PublicModule.g_ActiveModelDocument.Name.Substring(0, (RAP.PublicModule.g_ActiveModelDocument.Name.Length - 4))
 
             If Not Directory.Exists(dir.FullName & "/PDF") Then
                 Directory.CreateDirectory(dir.FullName & "\PDF")
@@ -288,7 +283,7 @@ Public Class frmPlotUtility
 
             ' Example: folder C:\Jobs\A and drawing Plan01 give "C:/Jobs/A/PDF/Plan01.pdf". The
             ' PDF subfolder is created beside the drawing when it is missing.
-            pdfFileName = (dir.FullName & "/PDF/" & PaperName).Replace("\", "/")
+            pdfFileName = (dir.FullName & "/PDF/" & drawingName).Replace("\", "/")
             pdfFileName = pdfFileName & ".pdf"
 
             'set layout
@@ -479,13 +474,13 @@ Public Class frmPlotUtility
                 ' The device info is refreshed after ConfigName changes so the media list below
                 ' belongs to the new device.
                 ObjLayout.RefreshPlotDeviceInfo()
-                Dim objvalue As Object = ObjLayout.GetCanonicalMediaNames
+                Dim canonicalNames As Object = ObjLayout.GetCanonicalMediaNames
                 ' The match is on the locale (display) name, case-insensitive. With no match the
                 ' fallback canonical name set above is kept.
-                For Each strMediaNamex As String In objvalue
+                For Each canonicalName As String In canonicalNames
 
-                    If ObjLayout.GetLocaleMediaName(strMediaNamex).ToUpper = sPaperSz.ToUpper Then
-                        strMediaName = strMediaNamex
+                    If ObjLayout.GetLocaleMediaName(canonicalName).ToUpper = sPaperSz.ToUpper Then
+                        strMediaName = canonicalName
                         Exit For
                     End If
 
@@ -710,9 +705,7 @@ Public Class frmPlotUtility
         _fs = New StreamWriter(RAP.PublicModule.g_CurrentProjectPath & "\PlotLog.txt", False)
 
         Dim Files() As String = Directory.GetFiles(dir.FullName + "\Ritdef", "*.dwg")
-        Dim ProjectDirectory As String = RAP.PublicModule.g_CurrentProjectPath
-        Dim ProjectPath = ProjectDirectory.Replace("\", "/")
-        Dim FileName, PaperName As String
+        Dim pdfFileName, drawingName As String
 
         Dim ObjLayout As IntelliCAD.Layout
         Dim dblLayoutHeight, dblLayoutWidth As Double
@@ -740,14 +733,14 @@ Public Class frmPlotUtility
 
             'Open the current document
             RAP.PublicModule.g_ActiveModelDocument = RAP.PublicModule.g_ADTApplication2.Documents.Open(CurrentFile, False)
-            PaperName = RAP.PublicModule.g_ActiveModelDocument.Name.Substring(0, (RAP.PublicModule.g_ActiveModelDocument.Name.Length - 4))
+            drawingName = RAP.PublicModule.g_ActiveModelDocument.Name.Substring(0, (RAP.PublicModule.g_ActiveModelDocument.Name.Length - 4))
 
             If Not Directory.Exists(dir.FullName & "/PDF") Then
                 Directory.CreateDirectory(dir.FullName & "\PDF")
             End If
 
-            FileName = (dir.FullName & "/PDF/" & PaperName).Replace("\", "/")
-            FileName = FileName & ".pdf"
+            pdfFileName = (dir.FullName & "/PDF/" & drawingName).Replace("\", "/")
+            pdfFileName = pdfFileName & ".pdf"
 
             'Get the object of the Layout
             If RAP.PublicModule.g_ActiveModelDocument.ActiveSpace = IntelliCAD.PMSpace.vicModelSpace Then
@@ -767,7 +760,7 @@ Public Class frmPlotUtility
 
             ' The style and paper size come from the same workbook row. Without a row they default
             ' to "acad.ctb" and "A1x2x2".
-            Dim PlotStyle = GetPlotStyleFormatDrawingName(PaperName)
+            Dim PlotStyle = GetPlotStyleFormatDrawingName(drawingName)
             ObjLayout.StyleSheet = PlotStyle
             'change the current plot device
             'Add Paper size to layout
@@ -776,7 +769,7 @@ Public Class frmPlotUtility
 
             _fs.WriteLine("getting paper size DataTable")
             Try
-                sPaperSz = GetPaperSizeFormatDrawingName(PaperName)
+                sPaperSz = GetPaperSizeFormatDrawingName(drawingName)
             Catch ex As Exception
 
             End Try
@@ -786,13 +779,13 @@ Public Class frmPlotUtility
             Dim mediaNames() As String = ObjLayout.GetCanonicalMediaNames()
 
             ObjLayout.RefreshPlotDeviceInfo()
-            Dim objvalue As Object = ObjLayout.GetCanonicalMediaNames
+            Dim canonicalNames As Object = ObjLayout.GetCanonicalMediaNames
             ' Paper size from the workbook is matched against locale media names,
             ' case-insensitive. With no match the fallback name set above is used.
-            For Each strMediaNamex As String In objvalue
+            For Each canonicalName As String In canonicalNames
 
-                If ObjLayout.GetLocaleMediaName(strMediaNamex).ToUpper = sPaperSz.ToUpper Then
-                    strMediaName = strMediaNamex
+                If ObjLayout.GetLocaleMediaName(canonicalName).ToUpper = sPaperSz.ToUpper Then
+                    strMediaName = canonicalName
                     Exit For
                 End If
 
@@ -813,7 +806,7 @@ Public Class frmPlotUtility
 
             'Get the object of PlotManager
             Dim ObjPlotManager As IntelliCAD.PlotManager = RAP.PublicModule.g_ADTApplication2.PlotManager
-            _fs.WriteLine("Plotting: " & FileName)
+            _fs.WriteLine("Plotting: " & pdfFileName)
             'Plot the DWG to PDF
             Try
                 ObjPlotManager.NumberOfCopies = 1 ' Before changes 04-02-2013
@@ -822,11 +815,11 @@ Public Class frmPlotUtility
                 ' Same registry hand-off as the settings-driven path: the output file is written
                 ' per drawing and must be in place before PrintToDevice runs.
                 WriteValue(Registry.CurrentUser, "SOFTWARE\IxdeRo PDF Writer", "BypassSaveAs", "1")
-                WriteValue(Registry.CurrentUser, "SOFTWARE\IxdeRo PDF Writer", "OutputFile", FileName)
+                WriteValue(Registry.CurrentUser, "SOFTWARE\IxdeRo PDF Writer", "OutputFile", pdfFileName)
 
-                If System.IO.File.Exists(FileName) Then
+                If System.IO.File.Exists(pdfFileName) Then
                     Try
-                        System.IO.File.Delete(FileName)
+                        System.IO.File.Delete(pdfFileName)
                     Catch ex As Exception
 
                     End Try
@@ -866,50 +859,50 @@ Public Class frmPlotUtility
     Private Function GetModelDrawingName(ByVal cDwgFileName As String) As String
 
         Dim DrawingName As String
-        Dim Data = (From r In RAP.PublicModule.ExcelData.Tables(1).Rows.Cast(Of DataRow)
+        Dim fileRow = (From r In RAP.PublicModule.ExcelData.Tables(1).Rows.Cast(Of DataRow)
                   Where Convert.ToString(r.Item("Summery of file name RDF and PDF")).ToUpper = cDwgFileName.ToUpper
                   Select r).FirstOrDefault()
 
-        DrawingName = Data("Summery of file name")
+        DrawingName = fileRow("Summery of file name")
 
         Return DrawingName
 
     End Function
     Private Function GetPaperSizeFormatDrawingName(ByVal cDwgFileName As String) As String
 
-        Dim PapaerSize As String
-        Dim Data = (From r In RAP.PublicModule.ExcelData.Tables(1).Rows.Cast(Of DataRow)
+        Dim paperSize As String
+        Dim fileRow = (From r In RAP.PublicModule.ExcelData.Tables(1).Rows.Cast(Of DataRow)
                  Where Convert.ToString(r.Item("Summery of file name RDF and PDF")).ToUpper = cDwgFileName.ToUpper
                  Select r).FirstOrDefault()
 
-        If Data Is Nothing Then
+        If fileRow Is Nothing Then
 
-            PapaerSize = "A1x2x2"
+            paperSize = "A1x2x2"
 
         Else
 
-            PapaerSize = Convert.ToString(Data("PaperSize"))
+            paperSize = Convert.ToString(fileRow("PaperSize"))
 
         End If
 
 
-        Return PapaerSize
+        Return paperSize
 
     End Function
     Private Function GetPlotStyleFormatDrawingName(ByVal cDwgFileName As String) As String
 
         Dim PlotStyle As String
-        Dim Data = (From r In RAP.PublicModule.ExcelData.Tables(1).Rows.Cast(Of DataRow)
+        Dim fileRow = (From r In RAP.PublicModule.ExcelData.Tables(1).Rows.Cast(Of DataRow)
                  Where Convert.ToString(r.Item("Summery of file name RDF and PDF")).ToUpper = cDwgFileName.ToUpper
                  Select r).FirstOrDefault()
 
-        If Data Is Nothing Then
+        If fileRow Is Nothing Then
 
             PlotStyle = "acad.ctb"
 
         Else
 
-            PlotStyle = Convert.ToString(Data("PlotStyle"))
+            PlotStyle = Convert.ToString(fileRow("PlotStyle"))
 
         End If
 
@@ -943,7 +936,7 @@ Public Class frmPlotUtility
     ''' </summary>
     Private Function GetPaperSize() As String
 
-        Dim PapaerSize As String = "A1x2x2"
+        Dim paperSize As String = "A1x2x2"
         Dim objEntity As IntelliCAD.Entity
         Dim objBlkInsert As IntelliCAD.BlockInsert
         Dim objAttribute As IntelliCAD.Attribute
@@ -969,7 +962,7 @@ Public Class frmPlotUtility
             End If
         Next
 
-        Return PapaerSize
+        Return paperSize
 
     End Function
 
