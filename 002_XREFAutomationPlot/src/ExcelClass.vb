@@ -9,7 +9,6 @@ Public Class ExcelClass_Plugin
         Dim ds As New DataSet()
         ' The file is opened read-only.
         Using spreadsheetDoc As SpreadsheetDocument = SpreadsheetDocument.Open(fileName, False)
-            Dim wbPart As WorkbookPart = spreadsheetDoc.WorkbookPart
             Dim sheetList As IEnumerable(Of Sheet) = spreadsheetDoc.WorkbookPart.Workbook.GetFirstChild(Of Sheets)().Elements(Of Sheet)()
             For Each currentSheet As Sheet In sheetList
                 Dim dt As DataTable = New DataTable()
@@ -25,16 +24,16 @@ Public Class ExcelClass_Plugin
                     dt.Columns.Add(GetCellValue(spreadsheetDoc, headerCell))
                 Next
                 For Each currentRow As Row In rows
-                    Dim tempRow As DataRow = dt.NewRow()
+                    Dim newRow As DataRow = dt.NewRow()
                     ' Each cell goes in the column named by its reference ("C7" is the third), as
                     ' Excel leaves empty cells out of the file. A cell without a reference follows
                     ' the one before it. A cell past the header row's columns throws.
                     Dim i As Integer = -1
                     For Each currentCell As Cell In currentRow.Descendants(Of Cell)()
                         i = If(currentCell.CellReference Is Nothing, i + 1, GetColumnIndex(currentCell.CellReference.Value))
-                        tempRow(i) = GetCellValue(spreadsheetDoc, currentCell)
+                        newRow(i) = GetCellValue(spreadsheetDoc, currentCell)
                     Next
-                    dt.Rows.Add(tempRow)
+                    dt.Rows.Add(newRow)
                 Next
                 ' The header row was also copied in as a data row by the loop above, so it is
                 ' dropped here and only data rows remain.
@@ -220,7 +219,7 @@ Namespace RAP
         Public Sub New(ByVal dr As DataRow)
             m_data = New Hashtable
             For i As Integer = 0 To dr.Table.Columns.Count - 1
-                If Not Me.Contains(CType(i, Object)) Then
+                If Not Me.Contains(i) Then
                     m_data.Add(dr.Table.Columns.Item(i).ColumnName, dr.ItemArray.GetValue(i))
                 End If
             Next
