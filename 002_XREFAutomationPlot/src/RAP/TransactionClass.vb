@@ -146,8 +146,8 @@ Public Class TransactionClass
         Catch ex As Exception
             MsgBox("Error in SaveAs Model Drawing :" & ex.Message)
             _fs.WriteLine("Error in Save As :" & destDir.FullName + "\" & deldwg & ".dwg")
-            _fs.WriteLine(ex.Message.ToString())
-            If ex.InnerException IsNot Nothing Then _fs.WriteLine(ex.InnerException.Message.ToString())
+            _fs.WriteLine(ex.Message)
+            If ex.InnerException IsNot Nothing Then _fs.WriteLine(ex.InnerException.Message)
         End Try
 
         g_ActiveModelDocument.Close()
@@ -159,8 +159,8 @@ Public Class TransactionClass
         Catch ex As Exception
             MsgBox("Error in Open Saved Model Drawing :" & ex.Message)
             _fs.WriteLine("Error in Opening : " & destDir.FullName & "\" & deldwg & ".dwg")
-            _fs.WriteLine(ex.Message.ToString())
-            If ex.InnerException IsNot Nothing Then _fs.WriteLine(ex.InnerException.Message.ToString())
+            _fs.WriteLine(ex.Message)
+            If ex.InnerException IsNot Nothing Then _fs.WriteLine(ex.InnerException.Message)
             Exit Sub
         End Try
 
@@ -195,8 +195,8 @@ Public Class TransactionClass
             MsgBox("Error in Attaching Model Drawing :" & ex.Message)
             _fs.WriteLine("Error in Attaching Model Drawing : fullpath :" & g_ModelPath + "\" + modeldwg & ".dwg")
             _fs.WriteLine("Error in Attaching Model Drawing : filename :" & modeldwg)
-            _fs.WriteLine(ex.Message.ToString())
-            If ex.InnerException IsNot Nothing Then _fs.WriteLine(ex.InnerException.Message.ToString())
+            _fs.WriteLine(ex.Message)
+            If ex.InnerException IsNot Nothing Then _fs.WriteLine(ex.InnerException.Message)
         End Try
 
         If g_CoordPath <> "" Then
@@ -213,8 +213,8 @@ Public Class TransactionClass
                 MsgBox("Error in Attaching Coordinates Drawing :" & ex.Message)
                 _fs.WriteLine("Error in Attaching Coord Drawing : fullpath :" & g_CoordPath)
                 _fs.WriteLine("Error in Attaching Coord Drawing : filename :" & attCoorddwg.Split(".")(0))
-                _fs.WriteLine(ex.Message.ToString())
-                If ex.InnerException IsNot Nothing Then _fs.WriteLine(ex.InnerException.Message.ToString())
+                _fs.WriteLine(ex.Message)
+                If ex.InnerException IsNot Nothing Then _fs.WriteLine(ex.InnerException.Message)
             End Try
         End If
 
@@ -232,8 +232,8 @@ Public Class TransactionClass
                 MsgBox("Error in Attaching Modulnt Drawing :" & ex.Message)
                 _fs.WriteLine("Error in Attaching Modulnt Drawing : fullpath :" & g_ModulntPath)
                 _fs.WriteLine("Error in Attaching Modulnt Drawing : filename :" & attModuledwg.Split(".")(0))
-                _fs.WriteLine(ex.Message.ToString())
-                If ex.InnerException IsNot Nothing Then _fs.WriteLine(ex.InnerException.Message.ToString())
+                _fs.WriteLine(ex.Message)
+                If ex.InnerException IsNot Nothing Then _fs.WriteLine(ex.InnerException.Message)
             End Try
         End If
 
@@ -246,9 +246,7 @@ Public Class TransactionClass
         End If
 
         If Not String.IsNullOrEmpty(_keyPlandwg) Then
-            Dim _keyplanDwgFullPath As String = g_KeyPlanPath
-
-            If File.Exists(_keyplanDwgFullPath) Then
+            If File.Exists(g_KeyPlanPath) Then
                 Try
                     Dim objIptPt As New IntelliCAD.Point
                     objIptPt.x = 0
@@ -261,8 +259,8 @@ Public Class TransactionClass
                     MsgBox("Error in Attaching Key Plan Drawing :" & ex.Message)
                     _fs.WriteLine("Error in Attaching Key Plan Drawing : fullpath :" & g_KeyPlanPath)
                     _fs.WriteLine("Error in Attaching Key Plan Drawing : filename :" & _keyPlandwg)
-                    _fs.WriteLine(ex.Message.ToString())
-                    If ex.InnerException IsNot Nothing Then _fs.WriteLine(ex.InnerException.Message.ToString())
+                    _fs.WriteLine(ex.Message)
+                    If ex.InnerException IsNot Nothing Then _fs.WriteLine(ex.InnerException.Message)
                 End Try
             End If
         End If
@@ -274,8 +272,8 @@ Public Class TransactionClass
             _fs.WriteLine("Attributes updated:")
         Catch ex As Exception
             MsgBox("Error in Attribute update :" & ex.Message)
-            _fs.WriteLine("Error in Attribute update :" & ex.Message.ToString())
-            If ex.InnerException IsNot Nothing Then _fs.WriteLine(ex.InnerException.Message.ToString())
+            _fs.WriteLine("Error in Attribute update :" & ex.Message)
+            If ex.InnerException IsNot Nothing Then _fs.WriteLine(ex.InnerException.Message)
         End Try
 
         ' Switches into the viewport so the zooms act on the model view inside it.
@@ -294,7 +292,7 @@ Public Class TransactionClass
                 _fs.WriteLine("Unloaded Xref " & attCoordXref.Name)
             Catch ex As Exception
                 _fs.WriteLine("Error: Unloading Xref " & attCoorddwg.Split(".")(0))
-                _fs.WriteLine("Error: Unloading Xref " & ex.Message.ToString())
+                _fs.WriteLine("Error: Unloading Xref " & ex.Message)
             End Try
         End If
 
@@ -305,7 +303,7 @@ Public Class TransactionClass
                 _fs.WriteLine("Unloaded Xref " & attModuleXref.Name)
             Catch ex As Exception
                 _fs.WriteLine("Error: Unloading Xref " & attModuledwg.Split(".")(0))
-                _fs.WriteLine("Error: Unloading Xref " & ex.Message.ToString())
+                _fs.WriteLine("Error: Unloading Xref " & ex.Message)
             End Try
         End If
 
