@@ -918,10 +918,10 @@ Public Class frmPlotUtility
     Private Function ValidatePlotStyle() As Boolean
         Dim plotstyles = (From r In RAP.PublicModule.ExcelData.Tables(1).Rows.Cast(Of DataRow) Select Convert.ToString(r.Item("PlotStyle"))).Distinct().ToArray()
 
-        For Each _plotStyle In plotstyles
-            If String.IsNullOrEmpty(_plotStyle) Then Continue For
+        For Each plotStyle In plotstyles
+            If String.IsNullOrEmpty(plotStyle) Then Continue For
 
-            Dim found = cmbPlotStyle.Items.Contains(_plotStyle)
+            Dim found = cmbPlotStyle.Items.Contains(plotStyle)
 
             If Not found Then Return False
 
