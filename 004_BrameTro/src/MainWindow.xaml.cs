@@ -183,32 +183,32 @@ namespace BrameTro
             }
 
             var identity = WindowsIdentity.GetCurrent();
-            var priciple = new WindowsPrincipal(identity);
-            var isElevated = priciple.IsInRole(WindowsBuiltInRole.Administrator);
+            var principal = new WindowsPrincipal(identity);
+            var isElevated = principal.IsInRole(WindowsBuiltInRole.Administrator);
             if (!isElevated)
             {
                 dockPanel1.Children.Clear();
-                var uijobs = new UI_NoAdmin();
-                uijobs.lbl_info.Content = "Vänligen installera " + Vars.vvscaption + " som administratör.";
-                dockPanel1.Children.Add(uijobs);
+                var page = new UI_NoAdmin();
+                page.lbl_info.Content = "Vänligen installera " + Vars.vvscaption + " som administratör.";
+                dockPanel1.Children.Add(page);
             }
 
             // OpenExeConfiguration needs the exe to exist, so an empty brandui.exe is created if
             // it is missing and deleted again afterwards. Compile date and version come from its
             // .config when present, otherwise the built-in defaults are used.
-            var slefile = new FileInfo(new FileInfo(System.Windows.Forms.Application.ExecutablePath).Directory.FullName + "\\brandui.exe");
+            var branduiExe = new FileInfo(new FileInfo(System.Windows.Forms.Application.ExecutablePath).Directory.FullName + "\\brandui.exe");
             var dfCompileDate = Vars.ConfigCompileDate;
             var dfVersion = Vars.SetupVersion;
             var configCreated = false;
-            if (!File.Exists(slefile.FullName))
+            if (!File.Exists(branduiExe.FullName))
             {
-                TextWriter tw = new StreamWriter(slefile.FullName);
+                TextWriter tw = new StreamWriter(branduiExe.FullName);
                 tw.Close();
                 configCreated = true;
             }
-            if (File.Exists(slefile.FullName.Replace(".exe", ".exe.config")))
+            if (File.Exists(branduiExe.FullName.Replace(".exe", ".exe.config")))
             {
-                var config = ConfigurationManager.OpenExeConfiguration(slefile.FullName);
+                var config = ConfigurationManager.OpenExeConfiguration(branduiExe.FullName);
                 try
                 {
                     dfCompileDate = config.AppSettings.Settings["CompileDate"].Value;
@@ -218,14 +218,13 @@ namespace BrameTro
                 {
                 }
             }
-            if (configCreated) File.Delete(slefile.FullName);
+            if (configCreated) File.Delete(branduiExe.FullName);
             lblcompiledate.Content = dfCompileDate;
             lblVersion.Content = dfVersion;
         }
 
         private void AppendToRichTextBox(RichTextBox richtxt, string msg)
         {
-            var test = true;
             // An empty message clears the box instead of appending. All changes are posted to the
             // Dispatcher, so this can be called from any thread.
             if (msg == string.Empty)
@@ -291,13 +290,13 @@ namespace BrameTro
 
             // Next stays disabled here. The license control receives the Next button so it can
             // control that button.
-            var uijobs = new UI_License(btn_Next, UI_License.OverlayStyle.WinForms);
+            var page = new UI_License(btn_Next, UI_License.OverlayStyle.WinForms);
 
 
-            uijobs.SetValue(DockPanel.DockProperty, Dock.Top);
+            page.SetValue(DockPanel.DockProperty, Dock.Top);
 
 
-            dockPanel1.Children.Add(uijobs);
+            dockPanel1.Children.Add(page);
             CurrentPage = Pages[1];
 
         }
@@ -327,20 +326,20 @@ namespace BrameTro
 
             dockPanel1.Children.Clear();
 
-            var uijobs = new UI_InternetSpeedProgress();
+            var page = new UI_InternetSpeedProgress();
 
 
-            uijobs.SetValue(DockPanel.DockProperty, Dock.Top);
+            page.SetValue(DockPanel.DockProperty, Dock.Top);
 
 
-            dockPanel1.Children.Add(uijobs);
+            dockPanel1.Children.Add(page);
 
 
             var getlicensedata = new GetLicenseBL();
             if (getlicensedata.IsNetworkAvailable())
             {
                 Asyncshowinternetspeed worker = new Asyncshowinternetspeed(showinternetspeed);
-                worker.BeginInvoke(uijobs, Dispatcher, new System.AsyncCallback(LoadInternetSpeedProgress_callback), null);
+                worker.BeginInvoke(page, Dispatcher, new System.AsyncCallback(LoadInternetSpeedProgress_callback), null);
 
             }
             else
@@ -356,7 +355,6 @@ namespace BrameTro
         }
         void SetProgressBarValue(System.Windows.Controls.ProgressBar progressbar, double value)
         {
-            var test = true;
             Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Background, new System.Threading.SendOrPostCallback((object state) =>
             {
                 progressbar.SetValue(System.Windows.Controls.Primitives.RangeBase.ValueProperty, value);
@@ -411,7 +409,6 @@ namespace BrameTro
         /// </summary>
         public bool LoadUIRegistrera(bool slowspeed, bool IsNetworkavailable)
         {
-            var test = true;
             Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Background, new System.Threading.SendOrPostCallback((object state) =>
             {
 
@@ -421,12 +418,12 @@ namespace BrameTro
                 btn_Next.IsEnabled = false;
 
 
-                var uijobs = new UI_Registera(btn_Next, slowspeed, IsNetworkavailable);
+                var page = new UI_Registera(btn_Next, slowspeed, IsNetworkavailable);
 
-                uijobs.SetValue(DockPanel.DockProperty, Dock.Top);
+                page.SetValue(DockPanel.DockProperty, Dock.Top);
 
 
-                dockPanel1.Children.Add(uijobs);
+                dockPanel1.Children.Add(page);
                 if (Vars.showlicterms) CurrentPage = Pages[4];
                 else CurrentPage = Pages[3];
             }), null);
@@ -441,13 +438,13 @@ namespace BrameTro
             btn_Next.IsEnabled = false;
 
 
-            var uijobs = new UI_BuyLT();
+            var page = new UI_BuyLT();
 
 
-            uijobs.SetValue(DockPanel.DockProperty, Dock.Top);
+            page.SetValue(DockPanel.DockProperty, Dock.Top);
 
 
-            dockPanel1.Children.Add(uijobs);
+            dockPanel1.Children.Add(page);
             if (Vars.showlicterms) CurrentPage = Pages[4];
             else CurrentPage = Pages[3];
             return true;
@@ -468,8 +465,8 @@ namespace BrameTro
             try
             {
                 var identity = WindowsIdentity.GetCurrent();
-                var priciple = new WindowsPrincipal(identity);
-                Vars.isElevated = priciple.IsInRole(WindowsBuiltInRole.Administrator);
+                var principal = new WindowsPrincipal(identity);
+                Vars.isElevated = principal.IsInRole(WindowsBuiltInRole.Administrator);
             }
             catch (Exception ex)
             {
@@ -480,13 +477,13 @@ namespace BrameTro
             // The current version's Uninstall subkey is tried first, then each earlier version
             // name in order. The first subkey that has an UnstLogPath value counts as the existing
             // install. A null result from every key means a fresh install.
-            var CheckRegistryResult = "SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Uninstall";
+            var uninstallKey = "SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Uninstall";
             string UninstallPath = null;
 
             try
             {
                 UninstallPath = RFunct.ReadValue(Microsoft.Win32.Registry.LocalMachine,
-                CheckRegistryResult + "\\" + Vars.vvsdirektVersion, "UnstLogPath");
+                uninstallKey + "\\" + Vars.vvsdirektVersion, "UnstLogPath");
             }
             catch (Exception ex)
             {
@@ -503,7 +500,7 @@ namespace BrameTro
                     try
                     {
                         UninstallPath = RFunct.ReadValue(Microsoft.Win32.Registry.LocalMachine,
-                        CheckRegistryResult + "\\" + Vars.vvsdirektVersionPrevious[i], "UnstLogPath");
+                        uninstallKey + "\\" + Vars.vvsdirektVersionPrevious[i], "UnstLogPath");
                         if (UninstallPath != null)
                         {
                             break;
@@ -689,9 +686,9 @@ namespace BrameTro
                 {
                     UI_License.getInstance().wbo.HideForm();
                 }
-                var uijobs = new UI_YesOrNo("Vill ni avbryta?", true);
+                var question = new UI_YesOrNo("Vill ni avbryta?", true);
 
-                uijobs.ShowDialog(dockPanel1);
+                question.ShowDialog(dockPanel1);
             }
 
 
@@ -705,31 +702,31 @@ namespace BrameTro
         public void showRetry()
         {
             var item = (String[])Vars.acadList[Convert.ToInt32(Vars.checkedIndex[0])];
-            var valprocename = string.Empty;
+            var processName = string.Empty;
             if (Convert.ToString(item[0]).ToLower().Contains("progecad"))
             {
                 if (Convert.ToString(item[0]).ToLower().Contains("2017") || Convert.ToString(item[0]).ToLower().Contains("2018") ||
                     Convert.ToString(item[0]).ToLower().Contains("2019") || Convert.ToString(item[0]).ToLower().Contains("2020") ||
                     Convert.ToString(item[0]).ToLower().Contains("2021") || Convert.ToString(item[0]).ToLower().Contains("2022") || Convert.ToString(item[0]).ToLower().Contains("2024"))
                 {
-                    valprocename = "pcad";
+                    processName = "pcad";
                 }
                 else
                 {
-                    valprocename = "icad";
+                    processName = "icad";
                 }
 
             }
             else if (Convert.ToString(item[0]).ToLower().Contains("bricscad"))
             {
-                valprocename = "bricscad";
+                processName = "bricscad";
             }
             else if (Convert.ToString(item[0]).ToLower().Contains("autocad"))
             {
-                valprocename = "acad";
+                processName = "acad";
             }
 
-            var processes = Process.GetProcesses().Where(p => (p.ProcessName.ToLower() == valprocename.ToLower())).ToArray();
+            var processes = Process.GetProcesses().Where(p => (p.ProcessName.ToLower() == processName.ToLower())).ToArray();
 
             var uiretry = new UI_Retry();
             uiretry.MESSAGE = "Innan avinstallation av " + Vars.vvscaption + " kan utföras måste " + item[0] + " stängas.";
@@ -764,7 +761,6 @@ namespace BrameTro
 
         void SetProgressBarValuefinish(System.Windows.Controls.ProgressBar progressbar, double value)
         {
-            var test = true;
             Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Background, new System.Threading.SendOrPostCallback((object state) =>
             {
                 progressbar.SetValue(System.Windows.Controls.Primitives.RangeBase.ValueProperty, value);
@@ -830,19 +826,19 @@ namespace BrameTro
                 return;
             }
             LogBL.WriteLog("Registar_Dlls required for progecad application");
-            var f1 = new FileInfo(CurrentCADProductPath + "\\IcadAuto.dll");
-            if (!f1.Exists)
+            var icadAuto = new FileInfo(CurrentCADProductPath + "\\IcadAuto.dll");
+            if (!icadAuto.Exists)
             {
-                LogBL.WriteLog(f1.FullName + " file not found");
+                LogBL.WriteLog(icadAuto.FullName + " file not found");
                 return;
             }
-            LogBL.WriteLog(f1.FullName + " file found");
+            LogBL.WriteLog(icadAuto.FullName + " file found");
             try
             {
                 // /s keeps regsvr32 silent, and the quotes allow spaces in the path. For example:
                 // /s "C:\Program Files\progeCAD\IcadAuto.dll".
                 string arguments = @"/s ""{0}""";
-                arguments = String.Format(arguments, f1.FullName);
+                arguments = String.Format(arguments, icadAuto.FullName);
 
                 System.Diagnostics.Process pProcess = new System.Diagnostics.Process();
                 pProcess.StartInfo.FileName = "regsvr32.exe";
@@ -975,7 +971,7 @@ namespace BrameTro
 
                 try
                 {
-                    int timout = 5000;
+                    int timeout = 5000;
                     ProcessStartInfo start = new ProcessStartInfo();
                     start.FileName = Vars.IxdeRopath + "\\Shortcut.vbs";
 
@@ -984,7 +980,7 @@ namespace BrameTro
                     // After that the file is deleted, so the next script can reuse the same name.
                     Process proc = Process.Start(start);
                     proc.WaitForInputIdle();
-                    proc.WaitForExit(timout);//5 second
+                    proc.WaitForExit(timeout);//5 second
                     if (!proc.HasExited)
                         if (proc.Responding)
                             proc.CloseMainWindow();
@@ -998,13 +994,13 @@ namespace BrameTro
                         {
                             try
                             {
-                                timout = 5000;
+                                timeout = 5000;
                                 start = new ProcessStartInfo();
                                 start.FileName = Vars.IxdeRopath + "\\Shortcut.vbs";
 
                                 proc = Process.Start(start);
                                 proc.WaitForInputIdle();
-                                proc.WaitForExit(timout);//5 second
+                                proc.WaitForExit(timeout);//5 second
                                 if (!proc.HasExited)
                                     if (proc.Responding)
                                         proc.CloseMainWindow();
@@ -1636,12 +1632,12 @@ namespace BrameTro
         public void LoadVersion()
         {
             dockPanel1.Children.Clear();
-            var uijobs = new UI_Version(Dispatcher, btn_Next);
+            var page = new UI_Version(Dispatcher, btn_Next);
 
-            uijobs.SetValue(DockPanel.DockProperty, Dock.Top);
+            page.SetValue(DockPanel.DockProperty, Dock.Top);
 
 
-            dockPanel1.Children.Add(uijobs);
+            dockPanel1.Children.Add(page);
 
             if (Vars.showlicterms) CurrentPage = Pages[2];
             else CurrentPage = Pages[1];
@@ -1893,11 +1889,11 @@ namespace BrameTro
 
             AsyncResult ret = (AsyncResult)ar;
             AsyncCopyfile worker = (AsyncCopyfile)ret.AsyncDelegate;
-            bool test = worker.EndInvoke(ar);
+            bool copied = worker.EndInvoke(ar);
 
             // Success shows the pre-finish page. Failure shows an "Installation Failed" page. Both
             // are built on the UI thread through the Dispatcher.
-            if (test)
+            if (copied)
             {
                 Thread thread = new Thread(() => UpdateMainWindowDockpanelTruePre(dockPanel1));
                 thread.Start();
@@ -1916,18 +1912,17 @@ namespace BrameTro
         /// </summary>
         private void UpdateMainWindowDockpanelTruePre(System.Windows.Controls.DockPanel dockPanel)
         {
-            var test = true;
             Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Background, new System.Threading.SendOrPostCallback((object state) =>
             {
                 dockPanel.Children.Clear();
-                var uifinish = new UI_PreFinishSub(Dispatcher, btn_Next);
+                var page = new UI_PreFinishSub(Dispatcher, btn_Next);
 
                 btn_Back.IsEnabled = false;
                 btn_Next.IsEnabled = true;
                 // Next is enabled and captioned "Fortsätt". Its click reaches the UI_PreFinishSub
                 // case in btn_Next_Click, which opens the finish page.
                 btn_Next.Content = "Fortsätt";
-                dockPanel.Children.Add(uifinish);
+                dockPanel.Children.Add(page);
                 Cursor = System.Windows.Input.Cursors.Arrow;
 
                 if (Vars.showlicterms) CurrentPage = Pages[5];
@@ -1938,7 +1933,6 @@ namespace BrameTro
 
         private void UpdateMainWindowDockpanelTrue(System.Windows.Controls.DockPanel dockPanel)
         {
-            var test = true;
             Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Background, new System.Threading.SendOrPostCallback((object state) =>
             {
                 dockPanel.Children.Clear();
@@ -1956,14 +1950,13 @@ namespace BrameTro
 
         private void UpdateMainWindowDockpanelFalse(System.Windows.Controls.DockPanel dockPanel)
         {
-            var test = true;
             Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Background, new System.Threading.SendOrPostCallback((object state) =>
             {
                 dockPanel.Children.Clear();
-                var uifinish = new UI_NoAutoCAD();
-                uifinish.lblNoAutoCAD.Text = Vars.vvscaption + " Installation Failed";
+                var page = new UI_NoAutoCAD();
+                page.lblNoAutoCAD.Text = Vars.vvscaption + " Installation Failed";
 
-                dockPanel.Children.Add(uifinish);
+                dockPanel.Children.Add(page);
                 Cursor = System.Windows.Input.Cursors.Arrow;
             }), null);
         }
@@ -1975,12 +1968,12 @@ namespace BrameTro
             btn_Next.IsEnabled = false;
             btn_Back.IsEnabled = true;
             dockPanel1.Children.Clear();
-            var uijobs = new UI_NoAutoCAD();
+            var page = new UI_NoAutoCAD();
 
 
-            uijobs.SetValue(DockPanel.DockProperty, Dock.Top);
+            page.SetValue(DockPanel.DockProperty, Dock.Top);
 
-            dockPanel1.Children.Add(uijobs);
+            dockPanel1.Children.Add(page);
         }
 
         private void LoadRegsitera()
@@ -1989,13 +1982,13 @@ namespace BrameTro
             btn_Next.IsEnabled = false;
             btn_Back.IsEnabled = true;
             dockPanel1.Children.Clear();
-            var uijobs = new UI_Registera();
+            var page = new UI_Registera();
 
 
-            uijobs.SetValue(DockPanel.DockProperty, Dock.Top);
+            page.SetValue(DockPanel.DockProperty, Dock.Top);
 
 
-            dockPanel1.Children.Add(uijobs);
+            dockPanel1.Children.Add(page);
         }
 
         /// <summary>
@@ -2006,9 +1999,9 @@ namespace BrameTro
         private void LoadAcadList()
         {
             Vars.IsRepairMode = InstallMode.Install;
-            var CheckRegistryResult = "SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Uninstall";
+            var uninstallKey = "SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Uninstall";
             var UninstallPath = RFunct.ReadValue(Microsoft.Win32.Registry.LocalMachine,
-            CheckRegistryResult + "\\" + Vars.vvsdirektVersion, "UnstLogPath");
+            uninstallKey + "\\" + Vars.vvsdirektVersion, "UnstLogPath");
             if (UninstallPath == null)
             {
                 for (var i = 0; i < Vars.vvsdirektVersionPrevious.Length; ++i)
@@ -2016,7 +2009,7 @@ namespace BrameTro
                     try
                     {
                         UninstallPath = RFunct.ReadValue(Microsoft.Win32.Registry.LocalMachine,
-                        CheckRegistryResult + "\\" + Vars.vvsdirektVersionPrevious[i], "UnstLogPath");
+                        uninstallKey + "\\" + Vars.vvsdirektVersionPrevious[i], "UnstLogPath");
                         if (UninstallPath != null)
                         {
                             break;
@@ -2115,13 +2108,13 @@ namespace BrameTro
                 dockPanel1.Children.Clear();
                 btn_Next.Content = "Nästa";
                 btn_Back.IsEnabled = true;
-                var uijobs = new UI_AcadList(btn_Next);
+                var page = new UI_AcadList(btn_Next);
 
 
-                uijobs.SetValue(DockPanel.DockProperty, Dock.Top);
+                page.SetValue(DockPanel.DockProperty, Dock.Top);
 
 
-                dockPanel1.Children.Add(uijobs);
+                dockPanel1.Children.Add(page);
                 if (Vars.showlicterms) CurrentPage = Pages[3];
                 else CurrentPage = Pages[2];
                 // Repair needs no user choice, so the wizard advances straight to copying.
