@@ -381,10 +381,7 @@ namespace BrameTro
             {
                 double stop = Environment.TickCount;
 
-                var roundint = Math.Floor(stop - start) / 1000;
-                var roundedTime = Math.Round(roundint, 4); // "4"=number of decimal places in result
-
-                if ((stop - start) >= (cutoff * 1.0))
+                if ((stop - start) >= cutoff)
                 {
                     return true;
                 }
@@ -392,7 +389,7 @@ namespace BrameTro
                 {
                     // Elapsed time as a share of the cutoff. For example, 2500 ms with a cutoff of
                     // 5000 gives 50.
-                    int percentage = Convert.ToInt32(((stop - start) * 100.0) / (cutoff * 1.0));
+                    int percentage = Convert.ToInt32(((stop - start) * 100.0) / cutoff);
                     Thread thread = new Thread(() => SetProgressBarValue(uiprogress.progressBar1, percentage));
                     thread.Start();
 
@@ -703,11 +700,11 @@ namespace BrameTro
         {
             var item = (String[])Vars.acadList[Convert.ToInt32(Vars.checkedIndex[0])];
             var processName = string.Empty;
-            if (Convert.ToString(item[0]).ToLower().Contains("progecad"))
+            if (item[0].ToLower().Contains("progecad"))
             {
-                if (Convert.ToString(item[0]).ToLower().Contains("2017") || Convert.ToString(item[0]).ToLower().Contains("2018") ||
-                    Convert.ToString(item[0]).ToLower().Contains("2019") || Convert.ToString(item[0]).ToLower().Contains("2020") ||
-                    Convert.ToString(item[0]).ToLower().Contains("2021") || Convert.ToString(item[0]).ToLower().Contains("2022") || Convert.ToString(item[0]).ToLower().Contains("2024"))
+                if (item[0].ToLower().Contains("2017") || item[0].ToLower().Contains("2018") ||
+                    item[0].ToLower().Contains("2019") || item[0].ToLower().Contains("2020") ||
+                    item[0].ToLower().Contains("2021") || item[0].ToLower().Contains("2022") || item[0].ToLower().Contains("2024"))
                 {
                     processName = "pcad";
                 }
@@ -717,11 +714,11 @@ namespace BrameTro
                 }
 
             }
-            else if (Convert.ToString(item[0]).ToLower().Contains("bricscad"))
+            else if (item[0].ToLower().Contains("bricscad"))
             {
                 processName = "bricscad";
             }
-            else if (Convert.ToString(item[0]).ToLower().Contains("autocad"))
+            else if (item[0].ToLower().Contains("autocad"))
             {
                 processName = "acad";
             }
@@ -1694,9 +1691,9 @@ namespace BrameTro
 
 
             // security check
-            if (Convert.ToString(item[0]).ToLower().Contains("progecad"))
+            if (item[0].ToLower().Contains("progecad"))
             {
-                if (Convert.ToString(item[0]).Contains("2013"))
+                if (item[0].Contains("2013"))
                 {
                     var path = item[2];
                     var version = RFunct.ReadValue(Microsoft.Win32.Registry.LocalMachine,
@@ -1719,7 +1716,7 @@ namespace BrameTro
 
 
                 }
-                else if (Convert.ToString(item[0]).Contains("2015"))
+                else if (item[0].Contains("2015"))
                 {
                     var path = item[2];
                     var version = RFunct.ReadValue(Microsoft.Win32.Registry.LocalMachine,
@@ -1742,7 +1739,7 @@ namespace BrameTro
                     }
 
                 }
-                else if (Convert.ToString(item[0]).Contains("2016"))
+                else if (item[0].Contains("2016"))
                 {
                     var path = item[2];
                     var version = RFunct.ReadValue(Microsoft.Win32.Registry.LocalMachine,
@@ -1769,7 +1766,7 @@ namespace BrameTro
             }
             // The LT edition is detected by a case-sensitive "LT" in the name of the product
             // chosen now, not of one chosen before Back.
-            IsAutoCADLT = Convert.ToString(item[0]).Contains("LT");
+            IsAutoCADLT = item[0].Contains("LT");
 
             var already_registered = false;
 
@@ -1793,8 +1790,8 @@ namespace BrameTro
 
             // These values are stored both in this window and in Vars. Shortcut creation, DLL
             // registration and starting the CAD program all read from them later.
-            CurrentProductName = Convert.ToString(item[0]);
-            CurrentCADProductPath = Convert.ToString(item[1]);
+            CurrentProductName = item[0];
+            CurrentCADProductPath = item[1];
             Vars.InstalledProductName = CurrentProductName;
             Vars.InstalledCurrentCADProductPath = CurrentCADProductPath;
 

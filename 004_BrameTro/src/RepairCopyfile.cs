@@ -985,7 +985,7 @@ namespace BrameTro
                     // The lambda captures the variable z, not its current value. A thread that
                     // starts late can read a later count, because z is incremented right after
                     // Start.
-                    thread = new Thread(() => SetProgressBarValue(progressbar, ((((double)z / (double)Files.Length) * 100.00) * 1.00)));
+                    thread = new Thread(() => SetProgressBarValue(progressbar, (double)z / Files.Length * 100.00));
                     thread.Start();
                     z += 1;
                 }
