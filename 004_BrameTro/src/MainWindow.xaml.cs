@@ -258,7 +258,7 @@ namespace BrameTro
             {
 
                 // Setup ends here on any Windows version other than 7, 8, 10 or 11.
-                if (!RegistryExt.GetOSFriendlyName())
+                if (!RegistryExt.IsSupportedWindows())
                 {
                     System.Windows.MessageBox.Show(Vars.vvscaption + " är utvecklat för operativsystemt Windows 7,8, 10 och 11. Denna dator har annat operativsystem, installationen avbryts.");
                     Environment.Exit(0);
@@ -617,13 +617,13 @@ namespace BrameTro
                     // the copy starts.
                     LogBL.WriteLog("Screen scaling factor : " + frmStatus.GetScalingFactorScreen());
                     LogBL.WriteLog("Dpi scaling factor : " + frmStatus.GetScalingFactorDpi());
-                    LogBL.WriteLog("Screen resolution W : " + frmStatus.GetScreenResolutionIsLessthanMinimum()[0]);
-                    LogBL.WriteLog("Screen resolution H : " + frmStatus.GetScreenResolutionIsLessthanMinimum()[1]);
+                    LogBL.WriteLog("Screen resolution W : " + frmStatus.GetScreenResolution()[0]);
+                    LogBL.WriteLog("Screen resolution H : " + frmStatus.GetScreenResolution()[1]);
                     // Copying starts only if the keys were written to the CAD application's
                     // registry.
                     if (RegistryExt.WriteDummyKeysToCADAppRegistry())
                     {
-                        LoadProgess();
+                        LoadProgress();
                     }
                     break;
             }
@@ -681,7 +681,7 @@ namespace BrameTro
                 // confirmation dialog is not covered by it.
                 if (CurrentPage.DisplayName.ToLower() == "acceptera licens")
                 {
-                    UI_License.getInstance().wbo.HideForm();
+                    UI_License.getInstance().overlay.HideForm();
                 }
                 var question = new UI_YesOrNo("Vill ni avbryta?", true);
 
@@ -774,7 +774,7 @@ namespace BrameTro
         {
             try
             {
-                Registar_Dlls();
+                RegisterDlls();
             }
             catch (Exception ex)
             {
@@ -784,7 +784,7 @@ namespace BrameTro
 
             try
             {
-                CreateShorcut((UI_Finish)ui);
+                CreateShortcut((UI_Finish)ui);
             }
             catch (Exception ex)
             {
@@ -815,7 +815,7 @@ namespace BrameTro
         /// Only progeCAD needs IcadAuto.dll registered. Other products and a missing DLL are logged
         /// and skipped.
         /// </summary>
-        public void Registar_Dlls()
+        public void RegisterDlls()
         {
             if (!CurrentCADProductPath.ToLower().Contains("progecad"))
             {
@@ -861,7 +861,7 @@ namespace BrameTro
         /// existing Autodesk Start menu shortcut is copied where one can be found, and a second
         /// script then adds whatever is still missing.
         /// </summary>
-        private void CreateShorcut(UI_Finish uifinish)
+        private void CreateShortcut(UI_Finish uifinish)
         {
             var desktop = Environment.GetFolderPath(Environment.SpecialFolder.Desktop);
             FileInfo acadshortcut = null;
@@ -1113,12 +1113,12 @@ namespace BrameTro
                 filename = Vars.InstalledCurrentCADProductPath + "\\bricscad.exe";
             }
 
-            // OpenCADAapp ends this process once the CAD program starts, so this must stay the
+            // OpenCADApp ends this process once the CAD program starts, so this must stay the
             // final step.
             if (uifinish.chk_open_ixderovvs.IsChecked.Value)
             {
 
-                OpenCADAapp();
+                OpenCADApp();
             }
         }
 
@@ -1129,7 +1129,7 @@ namespace BrameTro
         /// else uses acad.exe. The CAD program is not started directly. Its quoted path is passed
         /// to IxdeRoBRAND_Startup.exe.
         /// </summary>
-        public void OpenCADAapp()
+        public void OpenCADApp()
         {
             var filename = string.Empty;
 
@@ -1651,10 +1651,10 @@ namespace BrameTro
         }
 
         /// <summary>
-        /// LoadProgess expects the product list control to be the first child of the dock panel,
+        /// LoadProgress expects the product list control to be the first child of the dock panel,
         /// because the cast below depends on it.
         /// </summary>
-        private void LoadProgess()
+        private void LoadProgress()
         {
             // clear submitted resources
             UI_AcadList currentUIControl = (UI_AcadList)dockPanel1.Children[0];
@@ -1809,7 +1809,7 @@ namespace BrameTro
             if (Vars.AlreadyRegistered == "true")
             {
                 dockPanel1.Children.Clear();
-                LoadProgress16Sep2014();
+                StartCopy();
             }
             else
             {
@@ -1820,7 +1820,7 @@ namespace BrameTro
                 else
                 {
                     dockPanel1.Children.Clear();
-                    LoadProgress16Sep2014();
+                    StartCopy();
                 }
             }
         }
@@ -1830,7 +1830,7 @@ namespace BrameTro
         /// Framework supports. The UI thread is free during the copy, and callback receives the
         /// result.
         /// </summary>
-        public void LoadProgress16Sep2014()
+        public void StartCopy()
         {
             Cursor = System.Windows.Input.Cursors.Wait;
             btn_Back.Visibility = Visibility.Visible;
@@ -1973,7 +1973,7 @@ namespace BrameTro
             dockPanel1.Children.Add(page);
         }
 
-        private void LoadRegsitera()
+        private void LoadRegistera()
         {
 
             btn_Next.IsEnabled = false;
@@ -2097,7 +2097,7 @@ namespace BrameTro
                     Vars.acadList.Clear();
                     Vars.acadList.Add(regitem);
                     // Index 0 is pre-selected here so that the automatic Next below passes the
-                    // "exactly one product" check in LoadProgess.
+                    // "exactly one product" check in LoadProgress.
                     Vars.checkedIndex = new ArrayList();
                     Vars.checkedIndex.Add(0);
 

@@ -12,7 +12,7 @@ namespace BrameTro
         /// "Windows 10 Pro". Windows 11 also reports itself as "Windows 10" there. Server
         /// editions, older versions and a missing name give false.
         /// </summary>
-        public static bool GetOSFriendlyName()
+        public static bool IsSupportedWindows()
         {
             string productName = RFunct.ReadValue(Registry.LocalMachine, @"SOFTWARE\Microsoft\Windows NT\CurrentVersion", "ProductName");
             return productName != null && Regex.IsMatch(productName, @"^Windows (7|8|8\.1|10|11)\b");

@@ -7,7 +7,7 @@ using System.Windows.Media;
 namespace BrameTro
 {
     /// <summary>
-    /// The licence page. The licence text is shown in a WinForms window laid over the page (wbo);
+    /// The licence page. The licence text is shown in a WinForms window laid over the page (overlay);
     /// accepting enables Next, and Next goes on to the Version page.
     /// </summary>
     public partial class UI_License : UserControl
@@ -19,14 +19,14 @@ namespace BrameTro
 
         private static UI_License instance;
         private readonly Button MainWindow_btn_Next;
-        public LicenseOverlay wbo;
+        public LicenseOverlay overlay;
 
         public UI_License(Button btn_Next, OverlayStyle style)
         {
             InitializeComponent();
             instance = this;
             MainWindow_btn_Next = btn_Next;
-            wbo = new LicenseOverlay(licenseArea);
+            overlay = new LicenseOverlay(licenseArea);
             // Added after MainWindow's own handler, which has no case for this page.
             MainWindow_btn_Next.Click += btn_Next_Click;
         }
@@ -53,12 +53,12 @@ namespace BrameTro
             Window window = Window.GetWindow(this);
             window.Activated += Window_Changed;
             window.LocationChanged += Window_Changed;
-            wbo.ShowForm();
+            overlay.ShowForm();
         }
 
         private void Window_Changed(object sender, EventArgs e)
         {
-            wbo.ShowForm();
+            overlay.ShowForm();
         }
 
         private void UserControl_Unloaded(object sender, RoutedEventArgs e)
@@ -66,7 +66,7 @@ namespace BrameTro
             Window window = MainWindow.getInstance();
             window.Activated -= Window_Changed;
             window.LocationChanged -= Window_Changed;
-            wbo.Close();
+            overlay.Close();
         }
     }
 

@@ -18,7 +18,7 @@ namespace BrameTro
         /// <summary>
         /// Holds the most recently constructed page; nothing shown here reads it.
         /// </summary>
-        private static UI_PreFinishSub uiversion;
+        private static UI_PreFinishSub current;
         
 
         /// <summary>
@@ -27,7 +27,7 @@ namespace BrameTro
         public UI_PreFinishSub(Dispatcher _dispatcher,System.Windows.Controls.Button btn_Next)
         {
             this.InitializeComponent();
-            uiversion = this;
+            current = this;
             this.dispatcher = _dispatcher;
             this.MainWindow_btn_Next = btn_Next;
         }
@@ -39,14 +39,14 @@ namespace BrameTro
         private void UI_PreFinishSub_Loaded(object sender, RoutedEventArgs e)
         {
             txt_version.Document.Blocks.Clear();
-            AsyncUIVersion asyncUIversion = new AsyncUIVersion(SetInformation);
+            AsyncSetInformation setInformation = new AsyncSetInformation(SetInformation);
             // No callback is given and EndInvoke is never called, so exceptions must be handled
             // inside SetInformation.
-            asyncUIversion.BeginInvoke(null, null);
+            setInformation.BeginInvoke(null, null);
            
         }
 
-        private delegate void AsyncUIVersion();
+        private delegate void AsyncSetInformation();
 
         /// <summary>
         /// An empty message clears the box; any other message is appended on a new line. Both run

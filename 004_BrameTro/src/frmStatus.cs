@@ -31,7 +31,7 @@ namespace IxdeRoBRANDgetApplicationStatus
         /// <summary>
         /// Width and height of the primary screen in pixels.
         /// </summary>
-        public static int[] GetScreenResolutionIsLessthanMinimum()
+        public static int[] GetScreenResolution()
         {
             return new int[] { Screen.PrimaryScreen.Bounds.Width, Screen.PrimaryScreen.Bounds.Height };
         }

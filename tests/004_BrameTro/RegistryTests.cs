@@ -56,13 +56,13 @@ namespace BrameTro.Tests
             try
             {
                 RFunct.WriteValue(Registry.LocalMachine, versionKey, "ProductName", "Windows 10 Pro");
-                Assert.True(RegistryExt.GetOSFriendlyName());
+                Assert.True(RegistryExt.IsSupportedWindows());
 
                 RFunct.WriteValue(Registry.LocalMachine, versionKey, "ProductName", "Windows Server 2019 Standard");
-                Assert.False(RegistryExt.GetOSFriendlyName());
+                Assert.False(RegistryExt.IsSupportedWindows());
 
                 RFunct.DeleteValue(Registry.LocalMachine, versionKey, "ProductName");
-                Assert.False(RegistryExt.GetOSFriendlyName());
+                Assert.False(RegistryExt.IsSupportedWindows());
             }
             finally
             {
