@@ -531,10 +531,10 @@ namespace BrameTro
         /// </summary>
         private void deleteCUI()
         {
-            if (System.IO.File.Exists(Vars.IxdeRopath.ToString() + "\\" + Vars.vvsfilename + ".mnc")) System.IO.File.Delete(Vars.IxdeRopath.ToString() + "\\" + Vars.vvsfilename + ".mnc");
-            if (System.IO.File.Exists(Vars.IxdeRopath.ToString() + "\\" + Vars.vvsfilename + ".mns")) System.IO.File.Delete(Vars.IxdeRopath.ToString() + "\\" + Vars.vvsfilename + ".mns");
-            if (System.IO.File.Exists(Vars.IxdeRopath.ToString() + "\\" + Vars.vvsfilename + ".mnr")) System.IO.File.Delete(Vars.IxdeRopath.ToString() + "\\" + Vars.vvsfilename + ".mnr");
-            if (System.IO.File.Exists(Vars.IxdeRopath.ToString() + "\\" + Vars.vvsfilename + ".cuix")) System.IO.File.Delete(Vars.IxdeRopath.ToString() + "\\" + Vars.vvsfilename + ".cuix");
+            if (System.IO.File.Exists(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".mnc")) System.IO.File.Delete(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".mnc");
+            if (System.IO.File.Exists(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".mns")) System.IO.File.Delete(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".mns");
+            if (System.IO.File.Exists(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".mnr")) System.IO.File.Delete(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".mnr");
+            if (System.IO.File.Exists(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".cuix")) System.IO.File.Delete(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".cuix");
         }
     }
 }

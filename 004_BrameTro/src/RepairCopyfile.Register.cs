@@ -183,10 +183,10 @@ namespace BrameTro
         /// </summary>
         private void deleteCUI()
         {
-            if (File.Exists(Vars.IxdeRopath.ToString() + "\\" + Vars.vvsfilename + ".mnc")) File.Delete(Vars.IxdeRopath.ToString() + "\\" + Vars.vvsfilename + ".mnc");
-            if (File.Exists(Vars.IxdeRopath.ToString() + "\\" + Vars.vvsfilename + ".mns")) File.Delete(Vars.IxdeRopath.ToString() + "\\" + Vars.vvsfilename + ".mns");
-            if (File.Exists(Vars.IxdeRopath.ToString() + "\\" + Vars.vvsfilename + ".mnr")) File.Delete(Vars.IxdeRopath.ToString() + "\\" + Vars.vvsfilename + ".mnr");
-            if (File.Exists(Vars.IxdeRopath.ToString() + "\\" + Vars.vvsfilename + ".cuix")) File.Delete(Vars.IxdeRopath.ToString() + "\\" + Vars.vvsfilename + ".cuix");
+            if (File.Exists(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".mnc")) File.Delete(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".mnc");
+            if (File.Exists(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".mns")) File.Delete(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".mns");
+            if (File.Exists(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".mnr")) File.Delete(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".mnr");
+            if (File.Exists(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".cuix")) File.Delete(Vars.IxdeRopath + "\\" + Vars.vvsfilename + ".cuix");
         }
 
     }

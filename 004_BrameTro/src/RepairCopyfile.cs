@@ -971,17 +971,17 @@ namespace BrameTro
                 // Counting starts at 1, so the bar value is z / Files.Length * 100. With 400
                 // names, the first file reports 0.25 and the last reports 100.
                 int z = 1;
-                foreach (string Fl in Files)
+                foreach (string fileName in Files)
                 {
                     // Later steps move, rename or delete several of these extracted files, so the
                     // order of steps below matters.
-                    readRes(Fl, Vars.IxdeRopath.ToString(), _assembly);
-                    // Fl is a fresh variable on each iteration (C# 5 foreach rules), so each
+                    readRes(fileName, Vars.IxdeRopath, _assembly);
+                    // fileName is a fresh variable on each iteration (C# 5 foreach rules), so each
                     // thread shows its own file name. These threads are never joined, so label
                     // updates can arrive out of order and the loop never waits for them.
-                    thread = new Thread(() => UpdateProgress(progresslbl, "Kopiera filer: " + Fl + "..."));
+                    thread = new Thread(() => UpdateProgress(progresslbl, "Kopiera filer: " + fileName + "..."));
                     thread.Start();
-                    BrameTro.Class.LogBL.WriteLog("Kopiera filer: " + Vars.IxdeRopath + @"\" + Fl + "...");
+                    BrameTro.Class.LogBL.WriteLog("Kopiera filer: " + Vars.IxdeRopath + @"\" + fileName + "...");
                     // The lambda captures the variable z, not its current value. A thread that
                     // starts late can read a later count, because z is incremented right after
                     // Start.
