@@ -373,8 +373,8 @@ namespace BrameTro
             double start = System.Environment.TickCount;
 
             var getlicensedata = new GetLicenseBL();
-            AsyncGetDummyKey changedel = new AsyncGetDummyKey(getlicensedata.GetDummyKey);
-            changedel.BeginInvoke(null, null);
+            AsyncGetDummyKey getDummyKey = new AsyncGetDummyKey(getlicensedata.GetDummyKey);
+            getDummyKey.BeginInvoke(null, null);
             var cutoff = Convert.ToInt32(GblVal.SlowSpeedCutOff);
             // The loop polls with no sleep, posting a new progress update on every pass.
             while (!GblVal.ThreadCompleted)
@@ -599,8 +599,8 @@ namespace BrameTro
 
 
 
-            var chk = dockPanel1.Children[0];
-            switch (chk.ToString())
+            var shownPage = dockPanel1.Children[0];
+            switch (shownPage.ToString())
             {
                 case "BrameTro.UI_PreFinishSub":
                     UpdateMainWindowDockpanelTrue(dockPanel1);
@@ -643,10 +643,10 @@ namespace BrameTro
 
                 #region Change Save New
 
-                var chk = dockPanel1.Children[0];
+                var shownPage = dockPanel1.Children[0];
 
 
-                if (chk.ToString() == "BrameTro.UI_Finish")
+                if (shownPage.ToString() == "BrameTro.UI_Finish")
                 {
                     btn_Cancel.IsEnabled = false;
                     dockPanel1.Children.Clear();
@@ -665,7 +665,7 @@ namespace BrameTro
                     workerfinish.BeginInvoke(uiprogressfinish, null, null);
 
 
-                    FinishSetup(chk, uiprogressfinish);
+                    FinishSetup(shownPage, uiprogressfinish);
                 }
 
                 Close();
@@ -2142,8 +2142,8 @@ namespace BrameTro
         /// </summary>
         private void btn_Back_Click(object sender, RoutedEventArgs e)
         {
-            var chk = dockPanel1.Children[0];
-            switch (chk.ToString())
+            var shownPage = dockPanel1.Children[0];
+            switch (shownPage.ToString())
             {
                 case "BrameTro.UI_Version":
                     break;
