@@ -183,32 +183,32 @@ namespace BrameTro
             }
 
             var identity = WindowsIdentity.GetCurrent();
-            var priciple = new WindowsPrincipal(identity);
-            var isElevated = priciple.IsInRole(WindowsBuiltInRole.Administrator);
+            var principal = new WindowsPrincipal(identity);
+            var isElevated = principal.IsInRole(WindowsBuiltInRole.Administrator);
             if (!isElevated)
             {
                 dockPanel1.Children.Clear();
-                var uijobs = new UI_NoAdmin();
-                uijobs.lbl_info.Content = "Vänligen installera " + Vars.vvscaption + " som administratör.";
-                dockPanel1.Children.Add(uijobs);
+                var page = new UI_NoAdmin();
+                page.lbl_info.Content = "Vänligen installera " + Vars.vvscaption + " som administratör.";
+                dockPanel1.Children.Add(page);
             }
 
             // OpenExeConfiguration needs the exe to exist, so an empty brandui.exe is created if
             // it is missing and deleted again afterwards. Compile date and version come from its
             // .config when present, otherwise the built-in defaults are used.
-            var slefile = new FileInfo(new FileInfo(System.Windows.Forms.Application.ExecutablePath).Directory.FullName + "\\brandui.exe");
+            var branduiExe = new FileInfo(new FileInfo(System.Windows.Forms.Application.ExecutablePath).Directory.FullName + "\\brandui.exe");
             var dfCompileDate = Vars.ConfigCompileDate;
             var dfVersion = Vars.SetupVersion;
             var configCreated = false;
-            if (!File.Exists(slefile.FullName))
+            if (!File.Exists(branduiExe.FullName))
             {
-                TextWriter tw = new StreamWriter(slefile.FullName);
+                TextWriter tw = new StreamWriter(branduiExe.FullName);
                 tw.Close();
                 configCreated = true;
             }
-            if (File.Exists(slefile.FullName.Replace(".exe", ".exe.config")))
+            if (File.Exists(branduiExe.FullName.Replace(".exe", ".exe.config")))
             {
-                var config = ConfigurationManager.OpenExeConfiguration(slefile.FullName);
+                var config = ConfigurationManager.OpenExeConfiguration(branduiExe.FullName);
                 try
                 {
                     dfCompileDate = config.AppSettings.Settings["CompileDate"].Value;
@@ -218,14 +218,13 @@ namespace BrameTro
                 {
                 }
             }
-            if (configCreated) File.Delete(slefile.FullName);
+            if (configCreated) File.Delete(branduiExe.FullName);
             lblcompiledate.Content = dfCompileDate;
             lblVersion.Content = dfVersion;
         }
 
         private void AppendToRichTextBox(RichTextBox richtxt, string msg)
         {
-            var test = true;
             // An empty message clears the box instead of appending. All changes are posted to the
             // Dispatcher, so this can be called from any thread.
             if (msg == string.Empty)
@@ -259,7 +258,7 @@ namespace BrameTro
             {
 
                 // Setup ends here on any Windows version other than 7, 8, 10 or 11.
-                if (!RegistryExt.GetOSFriendlyName())
+                if (!RegistryExt.IsSupportedWindows())
                 {
                     System.Windows.MessageBox.Show(Vars.vvscaption + " är utvecklat för operativsystemt Windows 7,8, 10 och 11. Denna dator har annat operativsystem, installationen avbryts.");
                     Environment.Exit(0);
@@ -291,13 +290,13 @@ namespace BrameTro
 
             // Next stays disabled here. The license control receives the Next button so it can
             // control that button.
-            var uijobs = new UI_License(btn_Next, UI_License.OverlayStyle.WinForms);
+            var page = new UI_License(btn_Next, UI_License.OverlayStyle.WinForms);
 
 
-            uijobs.SetValue(DockPanel.DockProperty, Dock.Top);
+            page.SetValue(DockPanel.DockProperty, Dock.Top);
 
 
-            dockPanel1.Children.Add(uijobs);
+            dockPanel1.Children.Add(page);
             CurrentPage = Pages[1];
 
         }
@@ -327,20 +326,20 @@ namespace BrameTro
 
             dockPanel1.Children.Clear();
 
-            var uijobs = new UI_InternetSpeedProgress();
+            var page = new UI_InternetSpeedProgress();
 
 
-            uijobs.SetValue(DockPanel.DockProperty, Dock.Top);
+            page.SetValue(DockPanel.DockProperty, Dock.Top);
 
 
-            dockPanel1.Children.Add(uijobs);
+            dockPanel1.Children.Add(page);
 
 
             var getlicensedata = new GetLicenseBL();
             if (getlicensedata.IsNetworkAvailable())
             {
                 Asyncshowinternetspeed worker = new Asyncshowinternetspeed(showinternetspeed);
-                worker.BeginInvoke(uijobs, Dispatcher, new System.AsyncCallback(LoadInternetSpeedProgress_callback), null);
+                worker.BeginInvoke(page, Dispatcher, new System.AsyncCallback(LoadInternetSpeedProgress_callback), null);
 
             }
             else
@@ -356,7 +355,6 @@ namespace BrameTro
         }
         void SetProgressBarValue(System.Windows.Controls.ProgressBar progressbar, double value)
         {
-            var test = true;
             Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Background, new System.Threading.SendOrPostCallback((object state) =>
             {
                 progressbar.SetValue(System.Windows.Controls.Primitives.RangeBase.ValueProperty, value);
@@ -375,18 +373,15 @@ namespace BrameTro
             double start = System.Environment.TickCount;
 
             var getlicensedata = new GetLicenseBL();
-            AsyncGetDummyKey changedel = new AsyncGetDummyKey(getlicensedata.GetDummyKey);
-            changedel.BeginInvoke(null, null);
+            AsyncGetDummyKey getDummyKey = new AsyncGetDummyKey(getlicensedata.GetDummyKey);
+            getDummyKey.BeginInvoke(null, null);
             var cutoff = Convert.ToInt32(GblVal.SlowSpeedCutOff);
             // The loop polls with no sleep, posting a new progress update on every pass.
             while (!GblVal.ThreadCompleted)
             {
                 double stop = Environment.TickCount;
 
-                var roundint = Math.Floor(stop - start) / 1000;
-                var roundedTime = Math.Round(roundint, 4); // "4"=number of decimal places in result
-
-                if ((stop - start) >= (cutoff * 1.0))
+                if ((stop - start) >= cutoff)
                 {
                     return true;
                 }
@@ -394,7 +389,7 @@ namespace BrameTro
                 {
                     // Elapsed time as a share of the cutoff. For example, 2500 ms with a cutoff of
                     // 5000 gives 50.
-                    int percentage = Convert.ToInt32(((stop - start) * 100.0) / (cutoff * 1.0));
+                    int percentage = Convert.ToInt32(((stop - start) * 100.0) / cutoff);
                     Thread thread = new Thread(() => SetProgressBarValue(uiprogress.progressBar1, percentage));
                     thread.Start();
 
@@ -411,7 +406,6 @@ namespace BrameTro
         /// </summary>
         public bool LoadUIRegistrera(bool slowspeed, bool IsNetworkavailable)
         {
-            var test = true;
             Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Background, new System.Threading.SendOrPostCallback((object state) =>
             {
 
@@ -421,12 +415,12 @@ namespace BrameTro
                 btn_Next.IsEnabled = false;
 
 
-                var uijobs = new UI_Registera(btn_Next, slowspeed, IsNetworkavailable);
+                var page = new UI_Registera(btn_Next, slowspeed, IsNetworkavailable);
 
-                uijobs.SetValue(DockPanel.DockProperty, Dock.Top);
+                page.SetValue(DockPanel.DockProperty, Dock.Top);
 
 
-                dockPanel1.Children.Add(uijobs);
+                dockPanel1.Children.Add(page);
                 if (Vars.showlicterms) CurrentPage = Pages[4];
                 else CurrentPage = Pages[3];
             }), null);
@@ -441,13 +435,13 @@ namespace BrameTro
             btn_Next.IsEnabled = false;
 
 
-            var uijobs = new UI_BuyLT();
+            var page = new UI_BuyLT();
 
 
-            uijobs.SetValue(DockPanel.DockProperty, Dock.Top);
+            page.SetValue(DockPanel.DockProperty, Dock.Top);
 
 
-            dockPanel1.Children.Add(uijobs);
+            dockPanel1.Children.Add(page);
             if (Vars.showlicterms) CurrentPage = Pages[4];
             else CurrentPage = Pages[3];
             return true;
@@ -468,8 +462,8 @@ namespace BrameTro
             try
             {
                 var identity = WindowsIdentity.GetCurrent();
-                var priciple = new WindowsPrincipal(identity);
-                Vars.isElevated = priciple.IsInRole(WindowsBuiltInRole.Administrator);
+                var principal = new WindowsPrincipal(identity);
+                Vars.isElevated = principal.IsInRole(WindowsBuiltInRole.Administrator);
             }
             catch (Exception ex)
             {
@@ -480,13 +474,13 @@ namespace BrameTro
             // The current version's Uninstall subkey is tried first, then each earlier version
             // name in order. The first subkey that has an UnstLogPath value counts as the existing
             // install. A null result from every key means a fresh install.
-            var CheckRegistryResult = "SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Uninstall";
+            var uninstallKey = "SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Uninstall";
             string UninstallPath = null;
 
             try
             {
                 UninstallPath = RFunct.ReadValue(Microsoft.Win32.Registry.LocalMachine,
-                CheckRegistryResult + "\\" + Vars.vvsdirektVersion, "UnstLogPath");
+                uninstallKey + "\\" + Vars.vvsdirektVersion, "UnstLogPath");
             }
             catch (Exception ex)
             {
@@ -503,7 +497,7 @@ namespace BrameTro
                     try
                     {
                         UninstallPath = RFunct.ReadValue(Microsoft.Win32.Registry.LocalMachine,
-                        CheckRegistryResult + "\\" + Vars.vvsdirektVersionPrevious[i], "UnstLogPath");
+                        uninstallKey + "\\" + Vars.vvsdirektVersionPrevious[i], "UnstLogPath");
                         if (UninstallPath != null)
                         {
                             break;
@@ -605,8 +599,8 @@ namespace BrameTro
 
 
 
-            var chk = dockPanel1.Children[0];
-            switch (chk.ToString())
+            var shownPage = dockPanel1.Children[0];
+            switch (shownPage.ToString())
             {
                 case "BrameTro.UI_PreFinishSub":
                     UpdateMainWindowDockpanelTrue(dockPanel1);
@@ -623,13 +617,13 @@ namespace BrameTro
                     // the copy starts.
                     LogBL.WriteLog("Screen scaling factor : " + frmStatus.GetScalingFactorScreen());
                     LogBL.WriteLog("Dpi scaling factor : " + frmStatus.GetScalingFactorDpi());
-                    LogBL.WriteLog("Screen resolution W : " + frmStatus.GetScreenResolutionIsLessthanMinimum()[0]);
-                    LogBL.WriteLog("Screen resolution H : " + frmStatus.GetScreenResolutionIsLessthanMinimum()[1]);
+                    LogBL.WriteLog("Screen resolution W : " + frmStatus.GetScreenResolution()[0]);
+                    LogBL.WriteLog("Screen resolution H : " + frmStatus.GetScreenResolution()[1]);
                     // Copying starts only if the keys were written to the CAD application's
                     // registry.
                     if (RegistryExt.WriteDummyKeysToCADAppRegistry())
                     {
-                        LoadProgess();
+                        LoadProgress();
                     }
                     break;
             }
@@ -649,10 +643,10 @@ namespace BrameTro
 
                 #region Change Save New
 
-                var chk = dockPanel1.Children[0];
+                var shownPage = dockPanel1.Children[0];
 
 
-                if (chk.ToString() == "BrameTro.UI_Finish")
+                if (shownPage.ToString() == "BrameTro.UI_Finish")
                 {
                     btn_Cancel.IsEnabled = false;
                     dockPanel1.Children.Clear();
@@ -671,7 +665,7 @@ namespace BrameTro
                     workerfinish.BeginInvoke(uiprogressfinish, null, null);
 
 
-                    FinishSetup(chk, uiprogressfinish);
+                    FinishSetup(shownPage, uiprogressfinish);
                 }
 
                 Close();
@@ -687,11 +681,11 @@ namespace BrameTro
                 // confirmation dialog is not covered by it.
                 if (CurrentPage.DisplayName.ToLower() == "acceptera licens")
                 {
-                    UI_License.getInstance().wbo.HideForm();
+                    UI_License.getInstance().overlay.HideForm();
                 }
-                var uijobs = new UI_YesOrNo("Vill ni avbryta?", true);
+                var question = new UI_YesOrNo("Vill ni avbryta?", true);
 
-                uijobs.ShowDialog(dockPanel1);
+                question.ShowDialog(dockPanel1);
             }
 
 
@@ -705,31 +699,31 @@ namespace BrameTro
         public void showRetry()
         {
             var item = (String[])Vars.acadList[Convert.ToInt32(Vars.checkedIndex[0])];
-            var valprocename = string.Empty;
-            if (Convert.ToString(item[0]).ToLower().Contains("progecad"))
+            var processName = string.Empty;
+            if (item[0].ToLower().Contains("progecad"))
             {
-                if (Convert.ToString(item[0]).ToLower().Contains("2017") || Convert.ToString(item[0]).ToLower().Contains("2018") ||
-                    Convert.ToString(item[0]).ToLower().Contains("2019") || Convert.ToString(item[0]).ToLower().Contains("2020") ||
-                    Convert.ToString(item[0]).ToLower().Contains("2021") || Convert.ToString(item[0]).ToLower().Contains("2022") || Convert.ToString(item[0]).ToLower().Contains("2024"))
+                if (item[0].ToLower().Contains("2017") || item[0].ToLower().Contains("2018") ||
+                    item[0].ToLower().Contains("2019") || item[0].ToLower().Contains("2020") ||
+                    item[0].ToLower().Contains("2021") || item[0].ToLower().Contains("2022") || item[0].ToLower().Contains("2024"))
                 {
-                    valprocename = "pcad";
+                    processName = "pcad";
                 }
                 else
                 {
-                    valprocename = "icad";
+                    processName = "icad";
                 }
 
             }
-            else if (Convert.ToString(item[0]).ToLower().Contains("bricscad"))
+            else if (item[0].ToLower().Contains("bricscad"))
             {
-                valprocename = "bricscad";
+                processName = "bricscad";
             }
-            else if (Convert.ToString(item[0]).ToLower().Contains("autocad"))
+            else if (item[0].ToLower().Contains("autocad"))
             {
-                valprocename = "acad";
+                processName = "acad";
             }
 
-            var processes = Process.GetProcesses().Where(p => (p.ProcessName.ToLower() == valprocename.ToLower())).ToArray();
+            var processes = Process.GetProcesses().Where(p => (p.ProcessName.ToLower() == processName.ToLower())).ToArray();
 
             var uiretry = new UI_Retry();
             uiretry.MESSAGE = "Innan avinstallation av " + Vars.vvscaption + " kan utföras måste " + item[0] + " stängas.";
@@ -764,7 +758,6 @@ namespace BrameTro
 
         void SetProgressBarValuefinish(System.Windows.Controls.ProgressBar progressbar, double value)
         {
-            var test = true;
             Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Background, new System.Threading.SendOrPostCallback((object state) =>
             {
                 progressbar.SetValue(System.Windows.Controls.Primitives.RangeBase.ValueProperty, value);
@@ -781,7 +774,7 @@ namespace BrameTro
         {
             try
             {
-                Registar_Dlls();
+                RegisterDlls();
             }
             catch (Exception ex)
             {
@@ -791,7 +784,7 @@ namespace BrameTro
 
             try
             {
-                CreateShorcut((UI_Finish)ui);
+                CreateShortcut((UI_Finish)ui);
             }
             catch (Exception ex)
             {
@@ -822,7 +815,7 @@ namespace BrameTro
         /// Only progeCAD needs IcadAuto.dll registered. Other products and a missing DLL are logged
         /// and skipped.
         /// </summary>
-        public void Registar_Dlls()
+        public void RegisterDlls()
         {
             if (!CurrentCADProductPath.ToLower().Contains("progecad"))
             {
@@ -830,19 +823,19 @@ namespace BrameTro
                 return;
             }
             LogBL.WriteLog("Registar_Dlls required for progecad application");
-            var f1 = new FileInfo(CurrentCADProductPath + "\\IcadAuto.dll");
-            if (!f1.Exists)
+            var icadAuto = new FileInfo(CurrentCADProductPath + "\\IcadAuto.dll");
+            if (!icadAuto.Exists)
             {
-                LogBL.WriteLog(f1.FullName + " file not found");
+                LogBL.WriteLog(icadAuto.FullName + " file not found");
                 return;
             }
-            LogBL.WriteLog(f1.FullName + " file found");
+            LogBL.WriteLog(icadAuto.FullName + " file found");
             try
             {
                 // /s keeps regsvr32 silent, and the quotes allow spaces in the path. For example:
                 // /s "C:\Program Files\progeCAD\IcadAuto.dll".
                 string arguments = @"/s ""{0}""";
-                arguments = String.Format(arguments, f1.FullName);
+                arguments = String.Format(arguments, icadAuto.FullName);
 
                 System.Diagnostics.Process pProcess = new System.Diagnostics.Process();
                 pProcess.StartInfo.FileName = "regsvr32.exe";
@@ -868,7 +861,7 @@ namespace BrameTro
         /// existing Autodesk Start menu shortcut is copied where one can be found, and a second
         /// script then adds whatever is still missing.
         /// </summary>
-        private void CreateShorcut(UI_Finish uifinish)
+        private void CreateShortcut(UI_Finish uifinish)
         {
             var desktop = Environment.GetFolderPath(Environment.SpecialFolder.Desktop);
             FileInfo acadshortcut = null;
@@ -975,7 +968,7 @@ namespace BrameTro
 
                 try
                 {
-                    int timout = 5000;
+                    int timeout = 5000;
                     ProcessStartInfo start = new ProcessStartInfo();
                     start.FileName = Vars.IxdeRopath + "\\Shortcut.vbs";
 
@@ -984,7 +977,7 @@ namespace BrameTro
                     // After that the file is deleted, so the next script can reuse the same name.
                     Process proc = Process.Start(start);
                     proc.WaitForInputIdle();
-                    proc.WaitForExit(timout);//5 second
+                    proc.WaitForExit(timeout);//5 second
                     if (!proc.HasExited)
                         if (proc.Responding)
                             proc.CloseMainWindow();
@@ -998,13 +991,13 @@ namespace BrameTro
                         {
                             try
                             {
-                                timout = 5000;
+                                timeout = 5000;
                                 start = new ProcessStartInfo();
                                 start.FileName = Vars.IxdeRopath + "\\Shortcut.vbs";
 
                                 proc = Process.Start(start);
                                 proc.WaitForInputIdle();
-                                proc.WaitForExit(timout);//5 second
+                                proc.WaitForExit(timeout);//5 second
                                 if (!proc.HasExited)
                                     if (proc.Responding)
                                         proc.CloseMainWindow();
@@ -1120,12 +1113,12 @@ namespace BrameTro
                 filename = Vars.InstalledCurrentCADProductPath + "\\bricscad.exe";
             }
 
-            // OpenCADAapp ends this process once the CAD program starts, so this must stay the
+            // OpenCADApp ends this process once the CAD program starts, so this must stay the
             // final step.
             if (uifinish.chk_open_ixderovvs.IsChecked.Value)
             {
 
-                OpenCADAapp();
+                OpenCADApp();
             }
         }
 
@@ -1136,7 +1129,7 @@ namespace BrameTro
         /// else uses acad.exe. The CAD program is not started directly. Its quoted path is passed
         /// to IxdeRoBRAND_Startup.exe.
         /// </summary>
-        public void OpenCADAapp()
+        public void OpenCADApp()
         {
             var filename = string.Empty;
 
@@ -1636,12 +1629,12 @@ namespace BrameTro
         public void LoadVersion()
         {
             dockPanel1.Children.Clear();
-            var uijobs = new UI_Version(Dispatcher, btn_Next);
+            var page = new UI_Version(Dispatcher, btn_Next);
 
-            uijobs.SetValue(DockPanel.DockProperty, Dock.Top);
+            page.SetValue(DockPanel.DockProperty, Dock.Top);
 
 
-            dockPanel1.Children.Add(uijobs);
+            dockPanel1.Children.Add(page);
 
             if (Vars.showlicterms) CurrentPage = Pages[2];
             else CurrentPage = Pages[1];
@@ -1658,10 +1651,10 @@ namespace BrameTro
         }
 
         /// <summary>
-        /// LoadProgess expects the product list control to be the first child of the dock panel,
+        /// LoadProgress expects the product list control to be the first child of the dock panel,
         /// because the cast below depends on it.
         /// </summary>
-        private void LoadProgess()
+        private void LoadProgress()
         {
             // clear submitted resources
             UI_AcadList currentUIControl = (UI_AcadList)dockPanel1.Children[0];
@@ -1698,9 +1691,9 @@ namespace BrameTro
 
 
             // security check
-            if (Convert.ToString(item[0]).ToLower().Contains("progecad"))
+            if (item[0].ToLower().Contains("progecad"))
             {
-                if (Convert.ToString(item[0]).Contains("2013"))
+                if (item[0].Contains("2013"))
                 {
                     var path = item[2];
                     var version = RFunct.ReadValue(Microsoft.Win32.Registry.LocalMachine,
@@ -1723,7 +1716,7 @@ namespace BrameTro
 
 
                 }
-                else if (Convert.ToString(item[0]).Contains("2015"))
+                else if (item[0].Contains("2015"))
                 {
                     var path = item[2];
                     var version = RFunct.ReadValue(Microsoft.Win32.Registry.LocalMachine,
@@ -1746,7 +1739,7 @@ namespace BrameTro
                     }
 
                 }
-                else if (Convert.ToString(item[0]).Contains("2016"))
+                else if (item[0].Contains("2016"))
                 {
                     var path = item[2];
                     var version = RFunct.ReadValue(Microsoft.Win32.Registry.LocalMachine,
@@ -1773,7 +1766,7 @@ namespace BrameTro
             }
             // The LT edition is detected by a case-sensitive "LT" in the name of the product
             // chosen now, not of one chosen before Back.
-            IsAutoCADLT = Convert.ToString(item[0]).Contains("LT");
+            IsAutoCADLT = item[0].Contains("LT");
 
             var already_registered = false;
 
@@ -1797,8 +1790,8 @@ namespace BrameTro
 
             // These values are stored both in this window and in Vars. Shortcut creation, DLL
             // registration and starting the CAD program all read from them later.
-            CurrentProductName = Convert.ToString(item[0]);
-            CurrentCADProductPath = Convert.ToString(item[1]);
+            CurrentProductName = item[0];
+            CurrentCADProductPath = item[1];
             Vars.InstalledProductName = CurrentProductName;
             Vars.InstalledCurrentCADProductPath = CurrentCADProductPath;
 
@@ -1816,7 +1809,7 @@ namespace BrameTro
             if (Vars.AlreadyRegistered == "true")
             {
                 dockPanel1.Children.Clear();
-                LoadProgress16Sep2014();
+                StartCopy();
             }
             else
             {
@@ -1827,7 +1820,7 @@ namespace BrameTro
                 else
                 {
                     dockPanel1.Children.Clear();
-                    LoadProgress16Sep2014();
+                    StartCopy();
                 }
             }
         }
@@ -1837,7 +1830,7 @@ namespace BrameTro
         /// Framework supports. The UI thread is free during the copy, and callback receives the
         /// result.
         /// </summary>
-        public void LoadProgress16Sep2014()
+        public void StartCopy()
         {
             Cursor = System.Windows.Input.Cursors.Wait;
             btn_Back.Visibility = Visibility.Visible;
@@ -1893,11 +1886,11 @@ namespace BrameTro
 
             AsyncResult ret = (AsyncResult)ar;
             AsyncCopyfile worker = (AsyncCopyfile)ret.AsyncDelegate;
-            bool test = worker.EndInvoke(ar);
+            bool copied = worker.EndInvoke(ar);
 
             // Success shows the pre-finish page. Failure shows an "Installation Failed" page. Both
             // are built on the UI thread through the Dispatcher.
-            if (test)
+            if (copied)
             {
                 Thread thread = new Thread(() => UpdateMainWindowDockpanelTruePre(dockPanel1));
                 thread.Start();
@@ -1916,18 +1909,17 @@ namespace BrameTro
         /// </summary>
         private void UpdateMainWindowDockpanelTruePre(System.Windows.Controls.DockPanel dockPanel)
         {
-            var test = true;
             Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Background, new System.Threading.SendOrPostCallback((object state) =>
             {
                 dockPanel.Children.Clear();
-                var uifinish = new UI_PreFinishSub(Dispatcher, btn_Next);
+                var page = new UI_PreFinishSub(Dispatcher, btn_Next);
 
                 btn_Back.IsEnabled = false;
                 btn_Next.IsEnabled = true;
                 // Next is enabled and captioned "Fortsätt". Its click reaches the UI_PreFinishSub
                 // case in btn_Next_Click, which opens the finish page.
                 btn_Next.Content = "Fortsätt";
-                dockPanel.Children.Add(uifinish);
+                dockPanel.Children.Add(page);
                 Cursor = System.Windows.Input.Cursors.Arrow;
 
                 if (Vars.showlicterms) CurrentPage = Pages[5];
@@ -1938,7 +1930,6 @@ namespace BrameTro
 
         private void UpdateMainWindowDockpanelTrue(System.Windows.Controls.DockPanel dockPanel)
         {
-            var test = true;
             Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Background, new System.Threading.SendOrPostCallback((object state) =>
             {
                 dockPanel.Children.Clear();
@@ -1956,14 +1947,13 @@ namespace BrameTro
 
         private void UpdateMainWindowDockpanelFalse(System.Windows.Controls.DockPanel dockPanel)
         {
-            var test = true;
             Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Background, new System.Threading.SendOrPostCallback((object state) =>
             {
                 dockPanel.Children.Clear();
-                var uifinish = new UI_NoAutoCAD();
-                uifinish.lblNoAutoCAD.Text = Vars.vvscaption + " Installation Failed";
+                var page = new UI_NoAutoCAD();
+                page.lblNoAutoCAD.Text = Vars.vvscaption + " Installation Failed";
 
-                dockPanel.Children.Add(uifinish);
+                dockPanel.Children.Add(page);
                 Cursor = System.Windows.Input.Cursors.Arrow;
             }), null);
         }
@@ -1975,27 +1965,27 @@ namespace BrameTro
             btn_Next.IsEnabled = false;
             btn_Back.IsEnabled = true;
             dockPanel1.Children.Clear();
-            var uijobs = new UI_NoAutoCAD();
+            var page = new UI_NoAutoCAD();
 
 
-            uijobs.SetValue(DockPanel.DockProperty, Dock.Top);
+            page.SetValue(DockPanel.DockProperty, Dock.Top);
 
-            dockPanel1.Children.Add(uijobs);
+            dockPanel1.Children.Add(page);
         }
 
-        private void LoadRegsitera()
+        private void LoadRegistera()
         {
 
             btn_Next.IsEnabled = false;
             btn_Back.IsEnabled = true;
             dockPanel1.Children.Clear();
-            var uijobs = new UI_Registera();
+            var page = new UI_Registera();
 
 
-            uijobs.SetValue(DockPanel.DockProperty, Dock.Top);
+            page.SetValue(DockPanel.DockProperty, Dock.Top);
 
 
-            dockPanel1.Children.Add(uijobs);
+            dockPanel1.Children.Add(page);
         }
 
         /// <summary>
@@ -2006,9 +1996,9 @@ namespace BrameTro
         private void LoadAcadList()
         {
             Vars.IsRepairMode = InstallMode.Install;
-            var CheckRegistryResult = "SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Uninstall";
+            var uninstallKey = "SOFTWARE\\Microsoft\\Windows\\CurrentVersion\\Uninstall";
             var UninstallPath = RFunct.ReadValue(Microsoft.Win32.Registry.LocalMachine,
-            CheckRegistryResult + "\\" + Vars.vvsdirektVersion, "UnstLogPath");
+            uninstallKey + "\\" + Vars.vvsdirektVersion, "UnstLogPath");
             if (UninstallPath == null)
             {
                 for (var i = 0; i < Vars.vvsdirektVersionPrevious.Length; ++i)
@@ -2016,7 +2006,7 @@ namespace BrameTro
                     try
                     {
                         UninstallPath = RFunct.ReadValue(Microsoft.Win32.Registry.LocalMachine,
-                        CheckRegistryResult + "\\" + Vars.vvsdirektVersionPrevious[i], "UnstLogPath");
+                        uninstallKey + "\\" + Vars.vvsdirektVersionPrevious[i], "UnstLogPath");
                         if (UninstallPath != null)
                         {
                             break;
@@ -2107,7 +2097,7 @@ namespace BrameTro
                     Vars.acadList.Clear();
                     Vars.acadList.Add(regitem);
                     // Index 0 is pre-selected here so that the automatic Next below passes the
-                    // "exactly one product" check in LoadProgess.
+                    // "exactly one product" check in LoadProgress.
                     Vars.checkedIndex = new ArrayList();
                     Vars.checkedIndex.Add(0);
 
@@ -2115,13 +2105,13 @@ namespace BrameTro
                 dockPanel1.Children.Clear();
                 btn_Next.Content = "Nästa";
                 btn_Back.IsEnabled = true;
-                var uijobs = new UI_AcadList(btn_Next);
+                var page = new UI_AcadList(btn_Next);
 
 
-                uijobs.SetValue(DockPanel.DockProperty, Dock.Top);
+                page.SetValue(DockPanel.DockProperty, Dock.Top);
 
 
-                dockPanel1.Children.Add(uijobs);
+                dockPanel1.Children.Add(page);
                 if (Vars.showlicterms) CurrentPage = Pages[3];
                 else CurrentPage = Pages[2];
                 // Repair needs no user choice, so the wizard advances straight to copying.
@@ -2152,8 +2142,8 @@ namespace BrameTro
         /// </summary>
         private void btn_Back_Click(object sender, RoutedEventArgs e)
         {
-            var chk = dockPanel1.Children[0];
-            switch (chk.ToString())
+            var shownPage = dockPanel1.Children[0];
+            switch (shownPage.ToString())
             {
                 case "BrameTro.UI_Version":
                     break;
